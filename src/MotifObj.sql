@@ -173,7 +173,7 @@ BEGIN
     CREATE TEMP TABLE IF NOT EXISTS ms (k integer, code text, n integer, v double precision);
     CREATE TEMP TABLE IF NOT EXISTS gs (k integer, gap integer, score double precision);
     CREATE TEMP TABLE IF NOT EXISTS sc (k integer, p integer, score double precision);
-    CREATE TEMP TABLE IF NOT EXISTS suf (head integer, total double precision, starts integer[], gaps integer[], gscores double precision[]);
+    CREATE TEMP TABLE IF NOT EXISTS suf (head integer, rn bigint, total double precision, starts integer[], gaps integer[], gscores double precision[]);
     CREATE TEMP TABLE IF NOT EXISTS suf_next (LIKE suf);
     TRUNCATE ms, gs;
     FOR lvl IN 1..chain LOOP
@@ -196,28 +196,32 @@ BEGIN
         TRUNCATE sc, suf;
         FOR lvl IN 1..chain LOOP
             INSERT INTO sc
-            SELECT lvl, pp.p, coalesce(sum(ms.v), 0)
+            SELECT lvl, pp.p, coalesce(x.score, 0)
             FROM generate_series(0, length(piece.data) - len[lvl]) pp(p)
-            CROSS JOIN generate_series(1, len[lvl]) nn(n)
-            LEFT JOIN ms ON ms.k = lvl AND ms.n = nn.n AND ms.code = substr(piece.data, pp.p + nn.n, 1)
-            GROUP BY pp.p;
+            LEFT JOIN (SELECT l.i - ms.n AS p, sum(ms.v) AS score
+                       FROM generate_series(1, length(piece.data)) l(i)
+                       JOIN ms ON ms.k = lvl AND ms.code = substr(piece.data, l.i, 1)
+                       GROUP BY l.i - ms.n) x ON x.p = pp.p;
         END LOOP;
         ANALYZE sc;
 
-        -- The best ten chains that start with motif k at each start, from the last motif back.
-        INSERT INTO suf SELECT p, score, ARRAY[p], ARRAY[]::integer[], ARRAY[]::double precision[] FROM sc WHERE k = chain;
+        -- The best ten chains that start with motif k at each start, from the last motif back; RN
+        -- orders a start's chains as (total descending, later starts ascending) does.
+        INSERT INTO suf SELECT p, 1, score, ARRAY[p], ARRAY[]::integer[], ARRAY[]::double precision[] FROM sc WHERE k = chain;
         FOR lvl IN REVERSE chain - 1..1 LOOP
             TRUNCATE suf_next;
             INSERT INTO suf_next
-            SELECT head, total, starts, gaps, gscores FROM (
-                SELECT a.p AS head, a.score + g.score + s.total AS total, a.p || s.starts AS starts,
-                       g.gap || s.gaps AS gaps, g.score || s.gscores AS gscores,
-                       row_number() OVER (PARTITION BY a.p ORDER BY a.score + g.score + s.total DESC, s.starts) AS rn
-                FROM sc a
-                JOIN gs g ON g.k = lvl
-                JOIN suf s ON s.head = a.p + len[lvl] + g.gap
-                WHERE a.k = lvl) c
-            WHERE rn <= 10;
+            SELECT c.head, c.rn, c.total, c.head || s.starts, c.gap || s.gaps, c.gscore || s.gscores
+            FROM (SELECT a.p AS head, g.gap, g.score AS gscore, s.head AS shead, s.rn AS srn,
+                         a.score + g.score + s.total AS total,
+                         row_number() OVER (PARTITION BY CASE WHEN lvl > 1 THEN a.p END
+                                            ORDER BY a.score + g.score + s.total DESC, a.p, s.head, s.rn) AS rn
+                  FROM sc a
+                  JOIN gs g ON g.k = lvl
+                  JOIN suf s ON s.head = a.p + len[lvl] + g.gap
+                  WHERE a.k = lvl) c
+            JOIN suf s ON s.head = c.shead AND s.rn = c.srn
+            WHERE c.rn <= 10;
             TRUNCATE suf;
             INSERT INTO suf SELECT * FROM suf_next;
             ANALYZE suf;

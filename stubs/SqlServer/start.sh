@@ -19,7 +19,7 @@ if ! as_pg "$pgbin/pg_ctl" -D "$data" status >/dev/null 2>&1; then
   as_pg "$pgbin/pg_ctl" -D "$data" -w -l "$data/server.log" \
     -o "-p $MOTIF_PG_PORT -c listen_addresses=127.0.0.1 -k $data" start >/dev/null
 fi
-psql_pg() { as_pg psql -q -h "$data" -p "$MOTIF_PG_PORT" -U postgres -v ON_ERROR_STOP=1 "$@"; }
+psql_pg() { PGOPTIONS="-c client_min_messages=warning" as_pg psql -q -h "$data" -p "$MOTIF_PG_PORT" -U postgres -v ON_ERROR_STOP=1 "$@"; }
 psql_pg -d postgres -v pw="$password" <<'SQL'
 SELECT format('CREATE ROLE sa LOGIN SUPERUSER PASSWORD %L', :'pw') WHERE NOT EXISTS (SELECT 1 FROM pg_roles WHERE rolname = 'sa') \gexec
 SELECT format('ALTER ROLE sa PASSWORD %L', :'pw') \gexec
