@@ -15,6 +15,7 @@ Public Module Ui
     Private ReadOnly m_Ready As New ManualResetEvent(False)
     Private ReadOnly m_Answers As New Queue(Of Action(Of Form))
     Private ReadOnly m_Handled As New List(Of Form)
+    Private ReadOnly m_Ticks As New Dictionary(Of Form, Integer)
     Public ReadOnly Seen As New List(Of String)
 
     Public Sub Run(ByVal Body As Action)
@@ -34,16 +35,20 @@ Public Module Ui
             m_Ready.WaitOne()
         End If
         Dim Failure As Exception = Nothing
-        m_Control.Invoke(New MethodInvoker(Sub()
-                                               m_Answers.Clear()
-                                               Seen.Clear()
-                                               Try
-                                                   Body()
-                                                   If m_Answers.Count > 0 Then Throw New Exception(m_Answers.Count & " expected dialog(s) did not open; seen: " & String.Join(" / ", Seen))
-                                               Catch ex As Exception
-                                                   Failure = ex
-                                               End Try
-                                           End Sub))
+        Dim Done As New ManualResetEvent(False)
+        m_Control.BeginInvoke(New MethodInvoker(Sub()
+                                                    m_Answers.Clear()
+                                                    Seen.Clear()
+                                                    Try
+                                                        Body()
+                                                        If m_Answers.Count > 0 Then Throw New Exception(m_Answers.Count & " expected dialog(s) did not open")
+                                                    Catch ex As Exception
+                                                        Failure = ex
+                                                    End Try
+                                                    Done.Set()
+                                                End Sub))
+        If Not Done.WaitOne(120000) Then Failure = New TimeoutException("The test did not end")
+        If Failure IsNot Nothing AndAlso Seen.Count > 0 Then Failure = New Exception(Failure.Message & " (dialogs seen: " & String.Join(" / ", Seen) & ")", Failure)
         If Failure IsNot Nothing Then ExceptionDispatchInfo.Capture(Failure).Throw()
     End Sub
 
@@ -59,23 +64,67 @@ Public Module Ui
         Return Sub(f As Form) f.DialogResult = Result
     End Function
 
-    ''' <summary>Runs Body on the dialog (its controls are filled in), then lets it go on.</summary>
-    Public Function Handle(ByVal Body As Action(Of Form)) As Action(Of Form)
-        Return Body
+    ''' <summary>
+    ''' Answers a file dialog with Path, as typing it and pressing Open or Save does; typed again
+    ''' until the dialog closes, since the dialog may still be filling its folder view.
+    ''' </summary>
+    Public Function ChooseFile(ByVal Path As String) As Action(Of Form)
+        Return Sub(f As Form)
+                   Dim Tries As Integer = 0
+                   Dim Retry As New System.Windows.Forms.Timer With {.Interval = 300}
+                   AddHandler Retry.Tick, Sub()
+                                              Tries += 1
+                                              If f.IsDisposed OrElse Not f.Visible OrElse Tries > 20 Then
+                                                  Retry.Dispose()
+                                                  Return
+                                              End If
+                                              For Each List As ListView In Controls(f).OfType(Of ListView)()
+                                                  List.SelectedItems.Clear()
+                                              Next
+                                              Controls(f).OfType(Of System.Windows.Forms.ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = Path
+                                              Controls(f).OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = "Open" OrElse b.Text.Replace("&", "") = "Save").PerformClick()
+                                          End Sub
+                   AddHandler f.VisibleChanged, Sub()
+                                                    If Not f.Visible Then Tries = 100
+                                                End Sub
+                   Retry.Start()
+               End Sub
+    End Function
+
+    Public Function Controls(ByVal Parent As Control) As IEnumerable(Of Control)
+        Return Parent.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(Controls(c)))
     End Function
 
     Private Sub Answer(ByVal sender As Object, ByVal e As EventArgs)
         For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
             If Not f.Modal OrElse Not f.Visible OrElse m_Handled.Contains(f) Then Continue For
+            ' A dialog is answered on the third tick it is seen open, once it is fully shown.
+            m_Ticks(f) = If(m_Ticks.ContainsKey(f), m_Ticks(f), 0) + 1
+            If m_Ticks(f) < 3 Then Continue For
+            m_Ticks.Remove(f)
             m_Handled.Add(f)
+            ' A dialog form can be shown again (file dialogs are), and is then a new dialog.
+            Dim Shown As Form = f
+            Dim Hidden As EventHandler = Nothing
+            Hidden = Sub()
+                         If Shown.Visible Then Return
+                         m_Handled.Remove(Shown)
+                         RemoveHandler Shown.VisibleChanged, Hidden
+                     End Sub
+            AddHandler f.VisibleChanged, Hidden
             Seen.Add(f.Text & ": " & MessageText(f))
-            If m_Answers.Count > 0 Then
-                m_Answers.Dequeue()(f)
-            Else
-                f.DialogResult = DialogResult.Cancel
-            End If
+            ' Answered outside the timer's tick, so that a dialog the answer opens is answered too.
+            Dim Reply As Action(Of Form) = If(m_Answers.Count > 0, m_Answers.Dequeue(), Sub(d As Form) d.DialogResult = DialogResult.Cancel)
+            Dim Target As Form = f
+            m_Control.BeginInvoke(New MethodInvoker(Sub()
+                                                        Try
+                                                            Reply(Target)
+                                                        Catch ex As Exception
+                                                            Seen.Add("answer failed: " & ex.ToString())
+                                                            Target.DialogResult = DialogResult.Cancel
+                                                        End Try
+                                                    End Sub))
         Next
-        m_Handled.RemoveAll(Function(f) f.IsDisposed OrElse Not f.Visible)
     End Sub
 
     ''' <summary>A message box's text (Mono draws it from a private field).</summary>

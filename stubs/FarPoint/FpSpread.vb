@@ -93,6 +93,7 @@ Namespace FarPoint.Win.Spread
             Sheet.Grid.ContextMenu = ContextMenu
             AddHandler Sheet.Grid.CellValueChanged, AddressOf Grid_CellValueChanged
             AddHandler Sheet.Grid.CurrentCellDirtyStateChanged, AddressOf Grid_CurrentCellDirtyStateChanged
+            AddHandler Sheet.Grid.CellContentClick, AddressOf Grid_CurrentCellDirtyStateChanged
             AddHandler Sheet.Grid.KeyDown, AddressOf Grid_KeyDown
             AddHandler Sheet.Grid.DataError, AddressOf Grid_DataError
             m_Tabs.TabPages.Add(page)
@@ -108,14 +109,20 @@ Namespace FarPoint.Win.Spread
             Next
         End Sub
 
+        ''' <summary>An edited cell's row is ended at once, so the bound DataRow holds the value.</summary>
         Private Sub Grid_CellValueChanged(ByVal sender As Object, ByVal e As DataGridViewCellEventArgs)
+            Dim grid As DataGridView = CType(sender, DataGridView)
+            If e.RowIndex >= 0 AndAlso e.RowIndex < grid.Rows.Count Then
+                Dim Row As DataRowView = TryCast(grid.Rows(e.RowIndex).DataBoundItem, DataRowView)
+                If Row IsNot Nothing Then Row.EndEdit()
+            End If
             RaiseEvent Change(Me, New ChangeEventArgs(e.RowIndex, e.ColumnIndex))
         End Sub
 
         ''' <summary>A ticked box is committed at once, so the bound row changes with the click.</summary>
         Private Sub Grid_CurrentCellDirtyStateChanged(ByVal sender As Object, ByVal e As EventArgs)
             Dim grid As DataGridView = CType(sender, DataGridView)
-            If grid.IsCurrentCellDirty AndAlso TypeOf grid.CurrentCell Is DataGridViewCheckBoxCell Then
+            If TypeOf grid.CurrentCell Is DataGridViewCheckBoxCell AndAlso Not grid.CurrentCell.ReadOnly Then
                 grid.CommitEdit(DataGridViewDataErrorContexts.Commit)
             End If
         End Sub

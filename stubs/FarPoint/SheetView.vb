@@ -153,6 +153,7 @@ Namespace FarPoint.Win.Spread
         Private m_RowHeader As HeaderInfo
         Private m_DefaultStyle As StyleInfo
         Private m_SheetCornerStyle As StyleInfo
+        Private WithEvents m_Rebind As New Timer With {.Interval = 1}
 
         Public ActiveSkin As SheetSkin
         Public ReferenceStyle As Model.ReferenceStyle
@@ -186,9 +187,7 @@ Namespace FarPoint.Win.Spread
             AddHandler m_DefaultStyle.Changed, AddressOf ApplyStyles
             Grid.DataSource = Nothing
             Grid.Columns.Clear()
-            Grid.ColumnHeadersDefaultCellStyle = New DataGridViewCellStyle
-            Grid.RowHeadersDefaultCellStyle = New DataGridViewCellStyle
-            Grid.DefaultCellStyle = New DataGridViewCellStyle
+            ApplyStyles()
         End Sub
 
         Public Property SheetName() As String
@@ -299,6 +298,7 @@ Namespace FarPoint.Win.Spread
                 gc = newColumn
             End If
             Dim f As String = c.Field(Table)
+            If gc.DataPropertyName <> f Then m_Rebind.Start()
             gc.DataPropertyName = f
             gc.Name = f
             gc.HeaderText = IIf(c.Label Is Nothing, f, c.Label)
@@ -308,13 +308,20 @@ Namespace FarPoint.Win.Spread
             gc.SortMode = IIf(c.AllowAutoSort, DataGridViewColumnSortMode.Automatic, DataGridViewColumnSortMode.NotSortable)
         End Sub
 
+        ''' <summary>
+        ''' Binds the grid again once the columns' fields have changed (on the next turn of the
+        ''' message loop), so that its cells show and edit those fields.
+        ''' </summary>
+        Private Sub m_Rebind_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles m_Rebind.Tick
+            m_Rebind.Stop()
+            Grid.DataSource = Nothing
+            Grid.DataSource = m_DataSource
+        End Sub
+
         Private Sub ApplyStyles()
-            Grid.ColumnHeadersDefaultCellStyle = New DataGridViewCellStyle
-            m_ColumnHeader.DefaultStyle.ApplyTo(Grid.ColumnHeadersDefaultCellStyle)
-            Grid.RowHeadersDefaultCellStyle = New DataGridViewCellStyle
-            m_RowHeader.DefaultStyle.ApplyTo(Grid.RowHeadersDefaultCellStyle)
-            Grid.DefaultCellStyle = New DataGridViewCellStyle
-            m_DefaultStyle.ApplyTo(Grid.DefaultCellStyle)
+            Grid.ColumnHeadersDefaultCellStyle = m_ColumnHeader.DefaultStyle.Style(Grid, SystemColors.Control, SystemColors.ControlText)
+            Grid.RowHeadersDefaultCellStyle = m_RowHeader.DefaultStyle.Style(Grid, SystemColors.Control, SystemColors.ControlText)
+            Grid.DefaultCellStyle = m_DefaultStyle.Style(Grid, SystemColors.Window, SystemColors.ControlText)
         End Sub
 
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit

@@ -59,11 +59,17 @@ Namespace FarPoint.Win.Spread
             End Set
         End Property
 
-        Friend Sub ApplyTo(ByVal Style As DataGridViewCellStyle)
-            If Not m_BackColor.IsEmpty Then Style.BackColor = m_BackColor
-            If Not m_ForeColor.IsEmpty Then Style.ForeColor = m_ForeColor
-            If m_Font IsNot Nothing Then Style.Font = m_Font
-        End Sub
+        ''' <summary>A grid cell style with these settings, the given colours and the grid's font.</summary>
+        Friend Function Style(ByVal Grid As DataGridView, ByVal Back As Color, ByVal Fore As Color) As DataGridViewCellStyle
+            Dim s As New DataGridViewCellStyle
+            s.BackColor = IIf(m_BackColor.IsEmpty, Back, m_BackColor)
+            s.ForeColor = IIf(m_ForeColor.IsEmpty, Fore, m_ForeColor)
+            s.SelectionBackColor = SystemColors.Highlight
+            s.SelectionForeColor = SystemColors.HighlightText
+            s.Font = IIf(m_Font Is Nothing, Grid.Font, m_Font)
+            s.Alignment = DataGridViewContentAlignment.MiddleLeft
+            Return s
+        End Function
     End Class
 
     Public Class SheetTabInfo

@@ -1,0 +1,248 @@
+Imports FarPoint.Win.Spread
+Imports MotifScore
+Imports MotifScore.Globals
+
+''' <summary>The Motif Score window's jobs, through its own handlers.</summary>
+Public Class MotifScoreTests
+
+    Public Sub New()
+        Db.Fresh()
+        Db.LogIn("ann", "pw")
+    End Sub
+
+    Private Shared Sub AddDataSet(ByVal HeaderID As Integer, ByVal Description As String, ByVal FirstID As Integer, ByVal ParamArray Rows() As String)
+        Db.Exec("INSERT INTO motif_data_header VALUES (" & HeaderID & ", '" & Description & "')")
+        For i As Integer = 0 To Rows.Length - 1
+            Dim f() As String = Rows(i).Split(","c)
+            Db.Exec("INSERT INTO motif_data (header_id, id, sequence, flagged, description, protein_name, data) VALUES (" & _
+                    HeaderID & ", " & (FirstID + i) & ", 1, '" & f(0) & "', '" & f(1) & "', '" & f(2) & "', '" & f(3) & "')")
+        Next
+    End Sub
+
+    Private Shared Function OpenWindow() As frmMotifScore
+        Dim Window As New frmMotifScore
+        Window.Show()
+        Return Window
+    End Function
+
+    Private Shared Function Grid(ByVal Window As frmMotifScore) As FpSpread
+        Return CType(Member(Window, "dgData"), FpSpread)
+    End Function
+
+    Private Shared Function Sheet(ByVal Window As frmMotifScore, ByVal Index As Integer) As DataTable
+        Return CType(Grid(Window).Sheets(Index).DataSource, DataTable)
+    End Function
+
+    Private Shared Sub Refresh(ByVal Window As frmMotifScore, ByVal DataSet As Integer, Optional ByVal Description As String = "", Optional ByVal Data As String = "", Optional ByVal Flagged As Boolean = False)
+        Dim Combo As MotifScore.ComboBox = CType(Member(Window, "cboDataSet"), MotifScore.ComboBox)
+        Combo.FindByValue(CStr(DataSet))
+        CType(Member(Window, "txtDescription"), TextBox).Text = Description
+        CType(Member(Window, "txtData"), TextBox).Text = Data
+        CType(Member(Window, "chkFlagged"), CheckBox).Checked = Flagged
+        Click(Window, "cmdRefresh_Click")
+    End Sub
+
+    <Fact>
+    Public Sub DataSetList_ShowsEveryDataSetByDescriptionAndID()
+        AddDataSet(1, "First", 1, "N,P1,A,ACDE")
+        AddDataSet(2, "Second", 2, "N,P2,B,ACDE")
+        Ui.Run(Sub()
+                   Dim Window As frmMotifScore = OpenWindow()
+                   Dim Combo As MotifScore.ComboBox = CType(Member(Window, "cboDataSet"), MotifScore.ComboBox)
+                   Assert.Equal({"First [1]", "Second [2]"}, Combo.Items.Cast(Of Object).Select(Function(i) i.ToString()).OrderBy(Function(s) s).ToArray())
+                   Window.Dispose()
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub Refresh_FillsTheSheetsAndItsFiltersNarrowTheRows()
+        AddDataSet(1, "Set", 1, "Y,alpha,A,ACDE", "N,beta,B,CCCC", "Y,alphabet,C,GGGG")
+        Db.Exec("INSERT INTO motif (m_header_id, user_id, header_id, m1_start_pos, motif_1, m1_score, total_score, rank) VALUES " & _
+                "(1, " & ApplicationGlobals.UserID & ", 1, 0, 'AC', 2, 2, 1), (1, " & ApplicationGlobals.UserID & ", 1, 1, 'CD', 1, 1, 2)")
+        Db.Exec("INSERT INTO motif_1_score (m_header_id, user_id, code, position_1) VALUES (1, " & ApplicationGlobals.UserID & ", 'A', 1.5)")
+        Ui.Run(Sub()
+                   Dim Window As frmMotifScore = OpenWindow()
+                   Refresh(Window, 1)
+                   Assert.Equal(3, Sheet(Window, 0).Rows.Count)
+                   Assert.Equal(1, Sheet(Window, 1).Rows.Count)
+                   Assert.Equal(2, Sheet(Window, 2).Rows.Count)
+                   Assert.Equal(1.5, CDbl(Sheet(Window, 3).Rows(0)("POSITION_1")))
+                   Assert.Equal(New String() {"Data", "Motif - Top 1", "Motif - Top 10", "Motif 1 - Score", "Motif 2 - Score", "Motif 3 - Score", "Motif 4 - Score", "Gap Score Motif 1-2", "Gap Score Motif 2-3", "Gap Score Motif 3-4"}, _
+                                Enumerable.Range(0, 10).Select(Function(i) Grid(Window).Sheets(i).SheetName).ToArray())
+                   Refresh(Window, 1, "alpha")
+                   Assert.Equal(2, Sheet(Window, 0).Rows.Count)
+                   Refresh(Window, 1, "", "CCC")
+                   Assert.Equal("beta", Sheet(Window, 0).Rows(0)("DESCRIPTION"))
+                   Refresh(Window, 1, "", "", True)
+                   Assert.True(Sheet(Window, 0).Rows.Cast(Of DataRow).All(Function(r) CBool(r("FLAGGED"))))
+                   Assert.Equal(2, Sheet(Window, 0).Rows.Count)
+                   Window.Dispose()
+               End Sub)
+    End Sub
+
+    Private Shared Function NewSet(ByVal Window As frmMotifScore, ByVal FileName As String, ByVal Description As String) As Action(Of Form)
+        Return Sub(f As Form)
+                   CType(Member(f, "txtFileName"), TextBox).Text = FileName
+                   CType(Member(f, "txtDescription"), TextBox).Text = Description
+                   Click(f, "cmdOK_Click")
+               End Sub
+    End Function
+
+    <Fact>
+    Public Sub NewSet_StoresEachFastaRecordWithLongOnesInOverlappingPieces()
+        Dim Long1 As String = String.Concat(Enumerable.Range(0, 15000).Select(Function(i) "ACDEFGHIKLMNPQRSTVWY"(i Mod 20)))
+        Dim Fasta As String = Path.GetTempFileName()
+        File.WriteAllText(Fasta, ">P1 Gene_Symbol=ABC" & vbLf & "MKV" & vbLf & "LLA*" & vbLf & _
+                                 ">P2 Gene_Symbol=DEF" & vbLf & String.Join(vbLf, Enumerable.Range(0, 250).Select(Function(i) Long1.Substring(i * 60, 60))) & "*" & vbLf & _
+                                 ">P3" & vbLf & "GG" & vbLf)
+        Ui.Run(Sub()
+                   Dim Window As frmMotifScore = OpenWindow()
+                   Ui.Expect(NewSet(Window, Fasta, "My set"))
+                   Click(Window, "cmdNew_Click")
+                   Window.Dispose()
+               End Sub)
+        Assert.Equal("My set", Db.Scalar("SELECT description FROM motif_data_header WHERE header_id = 1"))
+        Dim Rows As DataTable = Db.Table("SELECT id, sequence, description, protein_name, data FROM motif_data ORDER BY id, sequence")
+        Assert.Equal({"P1|ABC|MKVLLA", "P3||GG"}, Rows.Rows.Cast(Of DataRow).Where(Function(r) r("DESCRIPTION") <> "P2").Select(Function(r) r("DESCRIPTION") & "|" & r("PROTEIN_NAME") & "|" & r("DATA")).ToArray())
+        Dim Pieces = Rows.Rows.Cast(Of DataRow).Where(Function(r) r("DESCRIPTION") = "P2").Select(Function(r) CStr(r("DATA"))).ToArray()
+        Assert.Equal("DEF", Rows.Select("DESCRIPTION = 'P2'")(0)("PROTEIN_NAME"))
+        Assert.Equal(1, Rows.Select("DESCRIPTION = 'P2'")(0)("SEQUENCE"))
+        Assert.Equal({Long1.Substring(0, 7000), Long1.Substring(6980, 7020), Long1.Substring(13980)}, Pieces)
+        Assert.Equal(3, Rows.Rows.Cast(Of DataRow).Select(Function(r) r("ID")).Distinct().Count())
+    End Sub
+
+    <Fact>
+    Public Sub NewSet_CancelAndRefusedInputChangeNothing()
+        Ui.Run(Sub()
+                   Dim Window As frmMotifScore = OpenWindow()
+                   Ui.Expect(Reply(DialogResult.Cancel))
+                   Click(Window, "cmdNew_Click")
+                   Ui.Expect(Sub(f As Form)
+                                 CType(Member(f, "txtFileName"), TextBox).Text = "/no/such/file.fasta"
+                                 CType(Member(f, "txtDescription"), TextBox).Text = "x"
+                                 Click(f, "cmdOK_Click")
+                                 Assert.NotEqual(DialogResult.Yes, f.DialogResult)
+                                 CType(Member(f, "txtFileName"), TextBox).Text = Path.GetTempFileName()
+                                 CType(Member(f, "txtDescription"), TextBox).Text = ""
+                                 Click(f, "cmdOK_Click")
+                                 Assert.NotEqual(DialogResult.Yes, f.DialogResult)
+                                 Click(f, "cmdCancel_Click")
+                             End Sub, Reply(DialogResult.OK), Reply(DialogResult.OK))
+                   Click(Window, "cmdNew_Click")
+                   Assert.Contains("does not exist", Seen(2))
+                   Assert.Contains("description", Seen(3))
+                   Window.Dispose()
+               End Sub)
+        Assert.Equal(0L, CLng(Db.Scalar("SELECT count(*) FROM motif_data_header")))
+    End Sub
+
+    Private Shared Function ScoreFile(ByVal ParamArray Lines() As String) As String
+        Dim Name As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".txt")
+        File.WriteAllLines(Name, Lines)
+        Return Name
+    End Function
+
+    <Fact>
+    Public Sub Upload_EachItemShowsOnItsOwnSheetAndReadsItsFile()
+        AddDataSet(1, "Set", 1, "N,P1,A,ACDE")
+        Ui.Run(Sub()
+                   Dim Window As frmMotifScore = OpenWindow()
+                   Refresh(Window, 1)
+                   Dim Items() As String = {"mnuUploadMotif1Score", "mnuUploadPost1Score", "mnuUploadMotif2Score", "mnuUploadMotif3Score", "mnuUploadGap1Score", "mnuUploadGap2Score", "mnuUploadGap3Score"}
+                   For SheetIndex As Integer = 0 To 9
+                       Grid(Window).ActiveSheetIndex = SheetIndex
+                       Click(Window, "ctmFiles_Popup")
+                       Dim Shown = Items.Where(Function(i) CType(Member(Window, i), MenuItem).Visible).ToArray()
+                       Assert.Equal(If(SheetIndex < 3, New String() {}, {Items(SheetIndex - 3)}), Shown)
+                   Next
+                   For k As Integer = 0 To 3
+                       Ui.Expect(ChooseFile(ScoreFile("A" & vbTab & (k + 1) & vbTab & "2.5", "C" & vbTab & "0" & vbTab & "0" & vbTab & "4")))
+                       Click(Window, Items(k) & "_Click")
+                       Dim Scores As DataTable = Sheet(Window, 3 + k)
+                       Assert.Equal({"A", "C"}, Scores.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("CODE"))).ToArray())
+                       Assert.Equal(CDbl(k + 1), Scores.Rows(0)("POSITION_1"))
+                       Assert.Equal(4.0, Scores.Rows(1)("POSITION_3"))
+                   Next
+                   For k As Integer = 4 To 6
+                       Ui.Expect(ChooseFile(ScoreFile("0" & vbTab & "1", "3" & vbTab & "0.5")))
+                       Click(Window, Items(k) & "_Click")
+                       Assert.Equal({"0=1", "3=0.5"}, Sheet(Window, 3 + k).Rows.Cast(Of DataRow).Select(Function(r) r("GAP") & "=" & r("SCORE")).ToArray())
+                   Next
+                   Assert.True(CBool(Member(Window, "DataChanged")))
+                   Window.Dispose()
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub Upload_ALineWithTooManyFieldsShowsAnErrorAndKeepsTheSheet()
+        AddDataSet(1, "Set", 1, "N,P1,A,ACDE")
+        Db.Exec("INSERT INTO motif_1_score (m_header_id, user_id, code, position_1) VALUES (1, " & ApplicationGlobals.UserID & ", 'W', 9)")
+        Ui.Run(Sub()
+                   Dim Window As frmMotifScore = OpenWindow()
+                   Refresh(Window, 1)
+                   Ui.Expect(ChooseFile(ScoreFile("A" & vbTab & "1", "C" & String.Concat(Enumerable.Repeat(vbTab & "1", 31)))), Reply(DialogResult.OK))
+                   Click(Window, "mnuUploadMotif1Score_Click")
+                   Assert.Equal(2, Seen.Count)
+                   Assert.Equal("W", Sheet(Window, 3).Rows(0)("CODE"))
+                   Assert.Equal(1, Sheet(Window, 3).Rows.Count)
+                   Window.Dispose()
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub Flags_ARowsBoxCheckAllAndUncheckAllChangeTheDataSheet()
+        AddDataSet(1, "Set", 1, "N,P1,A,ACDE", "Y,P2,B,ACDE")
+        Ui.Run(Sub()
+                   Dim Window As frmMotifScore = OpenWindow()
+                   Refresh(Window, 1)
+                   Dim Flags = Function() String.Join(",", Sheet(Window, 0).Rows.Cast(Of DataRow).Select(Function(r) CBool(r("FLAGGED")).ToString()))
+                   Assert.Equal("False,True", Flags())
+                   Assert.False(CBool(Member(Window, "DataChanged")))
+                   Ui.Pump()
+                   Dim View As DataGridView = Window.Controls.Cast(Of Control).SelectMany(Function(c) Ui.Controls(c)).OfType(Of DataGridView)().First()
+                   View.CurrentCell = View.Rows(0).Cells(1)
+                   Dim Space As New KeyEventArgs(Keys.Space)
+                   Member(View, "OnKeyDown", Space)
+                   Member(View, "OnKeyUp", Space)
+                   Assert.Equal("True,True", Flags())
+                   Assert.True(CBool(Member(Window, "DataChanged")))
+                   Click(Window, "cmdUncheckAll_Click")
+                   Assert.Equal("False,False", Flags())
+                   Click(Window, "cmdCheckAll_Click")
+                   Assert.Equal("True,True", Flags())
+                   Window.Dispose()
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub Save_WritesFlagsAndScoresInOneTransaction_AndAnEmptyScoreWritesNothing()
+        AddDataSet(1, "Set", 1, "N,P1,A,ACDE", "N,P2,B,ACDE")
+        Dim User As Integer = ApplicationGlobals.UserID
+        Db.Exec("INSERT INTO gapscoring_2 (m_header_id, user_id, gap, score) VALUES (1, " & User & ", 7, 7)")
+        Ui.Run(Sub()
+                   Dim Window As frmMotifScore = OpenWindow()
+                   Refresh(Window, 1)
+                   Click(Window, "cmdCheckAll_Click")
+                   Sheet(Window, 3).Rows.Add("A", 1.5)
+                   Sheet(Window, 7).Rows.Add(2, 0.25)
+                   Sheet(Window, 7).Rows.Add(3, 0)
+                   Assert.Equal(DialogResult.Yes, Member(Window, "Save"))
+                   Refresh(Window, 1)
+                   Assert.Equal(1.5, CDbl(Sheet(Window, 3).Rows(0)("POSITION_1")))
+                   Assert.Equal({"2=0.25"}, Sheet(Window, 7).Rows.Cast(Of DataRow).Select(Function(r) r("GAP") & "=" & r("SCORE")).ToArray())
+                   Assert.Equal({"7=7"}, Sheet(Window, 8).Rows.Cast(Of DataRow).Select(Function(r) r("GAP") & "=" & r("SCORE")).ToArray())
+
+                   Click(Window, "cmdUncheckAll_Click")
+                   Dim Row As DataRow = Sheet(Window, 4).Rows.Add("C")
+                   Row("POSITION_5") = DBNull.Value
+                   Ui.Expect(Reply(DialogResult.OK))
+                   Assert.Equal(DialogResult.No, Member(Window, "Save"))
+                   Assert.True(CBool(Member(Window, "DataChanged")))
+                   Window.Dispose()
+               End Sub)
+        Assert.Equal(2L, CLng(Db.Scalar("SELECT count(*) FROM motif_data WHERE flagged = 'Y'")))
+        Assert.Equal(1L, CLng(Db.Scalar("SELECT count(*) FROM motif_1_score")))
+        Assert.Equal(0L, CLng(Db.Scalar("SELECT count(*) FROM post_1_score")))
+    End Sub
+
+End Class
