@@ -245,4 +245,130 @@ Public Class MotifScoreTests
         Assert.Equal(0L, CLng(Db.Scalar("SELECT count(*) FROM post_1_score")))
     End Sub
 
+    <Fact>
+    Public Sub Paste_TwoTabSeparatedLinesFillTwoRowsOfAScoreSheet()
+        AddDataSet(1, "Set", 1, "N,P1,A,ACDE")
+        Db.Exec("INSERT INTO motif_1_score (m_header_id, user_id, code, position_1) VALUES (1, " & ApplicationGlobals.UserID & ", 'W', 9)")
+        Ui.Run(Sub()
+                   Dim Window As frmMotifScore = OpenWindow()
+                   Refresh(Window, 1)
+                   Grid(Window).ActiveSheetIndex = 3
+                   Ui.Pump()
+                   Dim View As DataGridView = CType(Member(Grid(Window).Sheets(3), "Grid"), DataGridView)
+                   View.CurrentCell = View.Rows(0).Cells(0)
+                   Clipboard.SetText("A" & vbTab & "1" & vbTab & "2" & vbCrLf & "C" & vbTab & "3" & vbTab & "4" & vbCrLf)
+                   Member(View, "OnKeyDown", New KeyEventArgs(Keys.Control Or Keys.V))
+                   Assert.Equal({"A:1:2", "C:3:4"}, Sheet(Window, 3).Rows.Cast(Of DataRow).Select(Function(r) r("CODE") & ":" & r("POSITION_1") & ":" & r("POSITION_2")).ToArray())
+                   Assert.True(CBool(Member(Window, "DataChanged")))
+                   Window.Dispose()
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ExportToExcel_WritesAnXlsWithTheSheetsHeadersAndValues()
+        AddDataSet(1, "Set", 1, "Y,P1,A,ACDE")
+        Db.Exec("INSERT INTO gapscoring_1 (m_header_id, user_id, gap, score) VALUES (1, " & ApplicationGlobals.UserID & ", 3, 0.5)")
+        Dim Target As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xls")
+        Ui.Run(Sub()
+                   ApplicationGlobals.DebugMode = 1
+                   Dim Window As frmMotifScore = OpenWindow()
+                   Refresh(Window, 1)
+                   ApplicationGlobals.DebugMode = 0
+                   Dim Field = GetType(ApplicationGlobals).GetField("m_Main", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+                   Field.SetValue(Nothing, New frmMain)
+                   Ui.Expect(ChooseFile(Target))
+                   Click(Window, "mnuExportToExcel_Click")
+                   Field.SetValue(Nothing, Nothing)
+                   Window.Dispose()
+               End Sub)
+        Using Input As New FileStream(Target, FileMode.Open)
+            Dim Book As New NPOI.HSSF.UserModel.HSSFWorkbook(Input)
+            Assert.Equal(10, Book.NumberOfSheets)
+            Dim Data = Book.GetSheet("Data")
+            Assert.Equal({"ID", " ", "Description", "Protein Name", "Data"}, Enumerable.Range(0, 5).Select(Function(i) Data.GetRow(0).GetCell(i).StringCellValue).ToArray())
+            Assert.Equal(1.0, Data.GetRow(1).GetCell(0).NumericCellValue)
+            Assert.True(Data.GetRow(1).GetCell(1).BooleanCellValue)
+            Assert.Equal("ACDE", Data.GetRow(1).GetCell(4).StringCellValue)
+            Dim Gaps = Book.GetSheet("Gap Score Motif 1-2")
+            Assert.Equal("Gap", Gaps.GetRow(0).GetCell(0).StringCellValue)
+            Assert.Equal(0.5, Gaps.GetRow(1).GetCell(1).NumericCellValue)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Close_WithUnsavedChangesAsks_CancelKeepsNoClosesYesSaves()
+        AddDataSet(1, "Set", 1, "N,P1,A,ACDE")
+        Ui.Run(Sub()
+                   Dim Window As frmMotifScore = OpenWindow()
+                   Refresh(Window, 1)
+                   Click(Window, "cmdCheckAll_Click")
+                   Ui.Expect(Reply(DialogResult.Cancel))
+                   Window.Close()
+                   Assert.Contains("Save Changes", LastSeen)
+                   Assert.False(Window.IsDisposed)
+                   Ui.Expect(Reply(DialogResult.Yes))
+                   Window.Close()
+                   Assert.True(Window.IsDisposed)
+                   Window = OpenWindow()
+                   Refresh(Window, 1)
+                   Click(Window, "cmdUncheckAll_Click")
+                   Ui.Expect(Reply(DialogResult.No))
+                   Window.Close()
+                   Assert.True(Window.IsDisposed)
+               End Sub)
+        Assert.Equal("Y", Db.Scalar("SELECT flagged FROM motif_data"))
+    End Sub
+
+    <Fact>
+    Public Sub Refresh_Over65000MotifRowsOffersTheExport_AndLoadsInOnePassAfterNoOrAFolderError()
+        AddDataSet(1, "Big", 1, "N,P1,A,ACDE", "N,P2,B,ACDE")
+        Db.Exec("INSERT INTO motif (m_header_id, user_id, header_id, rank) SELECT 1, " & ApplicationGlobals.UserID & ", 1 + g % 2, 1 + g % 10 FROM generate_series(0, 64999) g")
+        Ui.Run(Sub()
+                   Dim Window As frmMotifScore = OpenWindow()
+                   Ui.Expect(Reply(DialogResult.No))
+                   Refresh(Window, 1)
+                   Assert.Contains("65000 record(s)", LastSeen)
+                   Assert.Equal(65000, Sheet(Window, 2).Rows.Count)
+                   Ui.Expect(Reply(DialogResult.Yes), Reply(DialogResult.OK))
+                   Refresh(Window, 1)
+                   Assert.Contains("shell32", LastSeen)
+                   Assert.Equal(65000, Sheet(Window, 2).Rows.Count)
+                   Window.Dispose()
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ErrorDialog_ShowAndHideDetails_AndTheChoiceIsKept()
+        Ui.Run(Sub()
+                   Dim Main As New frmMain
+                   Ui.Expect(LogInAs("ann", "pw"))
+                   Main.Show()
+                   Dim Field = GetType(ApplicationGlobals).GetField("m_Main", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+                   Field.SetValue(Nothing, Main)
+                   Try
+                       ApplicationGlobals.ShowErrorDetails = Enums.ErrorMode.ErrorOnly
+                       Ui.Expect(Sub(f As Form)
+                                     Dim Details As ListView = CType(Member(f, "lvProperties"), ListView)
+                                     Assert.False(Details.Visible)
+                                     Click(f, "cmdShowDetails_Click")
+                                     Assert.True(Details.Visible)
+                                     Assert.Contains(Details.Items.Cast(Of ListViewItem), Function(i) i.Text = "Message" AndAlso i.SubItems(1).Text = "broken")
+                                     Click(f, "cmdOK_Click")
+                                 End Sub, Sub(f As Form)
+                                              Assert.True(CType(Member(f, "lvProperties"), ListView).Visible)
+                                              Click(f, "cmdShowDetails_Click")
+                                              Assert.False(CType(Member(f, "lvProperties"), ListView).Visible)
+                                              Click(f, "cmdOK_Click")
+                                          End Sub)
+                       Dim ShowError = GetType(frmMain).Assembly.GetType("MotifScore.Utils.CommonRoutines").GetMethod("ShowError")
+                       ShowError.Invoke(Nothing, {New InvalidOperationException("broken"), Nothing, Nothing, ""})
+                       ShowError.Invoke(Nothing, {New InvalidOperationException("broken"), Nothing, Nothing, ""})
+                       Assert.Equal(Enums.ErrorMode.ErrorOnly, ApplicationGlobals.ShowErrorDetails)
+                   Finally
+                       Field.SetValue(Nothing, Nothing)
+                       Main.Dispose()
+                   End Try
+               End Sub)
+    End Sub
+
 End Class

@@ -64,6 +64,10 @@ Public Module Ui
         Return Sub(f As Form) f.DialogResult = Result
     End Function
 
+    ''' <summary>Leaves a dialog to close itself.</summary>
+    Public ReadOnly Leave As Action(Of Form) = Sub(f As Form)
+                                               End Sub
+
     ''' <summary>
     ''' Answers a file dialog with Path, as typing it and pressing Open or Save does; typed again
     ''' until the dialog closes, since the dialog may still be filling its folder view.
@@ -88,6 +92,15 @@ Public Module Ui
                                                     If Not f.Visible Then Tries = 100
                                                 End Sub
                    Retry.Start()
+               End Sub
+    End Function
+
+    ''' <summary>Answers the login dialog with a user name and password, and OK.</summary>
+    Public Function LogInAs(ByVal UserName As String, ByVal Password As String) As Action(Of Form)
+        Return Sub(f As Form)
+                   CType(Member(f, "txtUserName"), TextBox).Text = UserName
+                   CType(Member(f, "txtPassword"), TextBox).Text = Password
+                   Click(f, "cmdOK_Click")
                End Sub
     End Function
 

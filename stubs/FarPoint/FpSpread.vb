@@ -3,6 +3,7 @@
 ' bound DataTable; SaveExcel writes an Excel 97-2003 file with NPOI.
 Imports System.ComponentModel
 Imports System.IO
+Imports System.Linq
 Imports NPOI.HSSF.UserModel
 Imports NPOI.SS.UserModel
 
@@ -147,17 +148,17 @@ Namespace FarPoint.Win.Spread
             Dim sheet As SheetView = ActiveSheet
             If sheet Is Nothing OrElse sheet.Table Is Nothing Then Return
             RaiseEvent ClipboardPasting(Me, New ClipboardPastingEventArgs)
-            Dim view As DataView = sheet.Table.DefaultView
-            Dim columns As New List(Of DataGridViewColumn)
+            Grid.EndEdit()
+            If Grid.CurrentRow IsNot Nothing Then
+                Dim Pending As DataRowView = TryCast(Grid.CurrentRow.DataBoundItem, DataRowView)
+                If Pending IsNot Nothing AndAlso Pending.IsNew Then Pending.CancelEdit()
+            End If
+            Dim view As List(Of DataRowView) = sheet.Table.DefaultView.Cast(Of DataRowView)().Where(Function(v) Not v.IsNew).ToList()
             Dim row As Integer = 0
             If Grid.CurrentCell IsNot Nothing Then row = Grid.CurrentCell.RowIndex
-            Dim c As DataGridViewColumn = Grid.Columns.GetFirstColumn(DataGridViewElementStates.Visible)
-            If Grid.CurrentCell IsNot Nothing Then c = Grid.Columns(Grid.CurrentCell.ColumnIndex)
-            While c IsNot Nothing
-                columns.Add(c)
-                c = Grid.Columns.GetNextColumn(c, DataGridViewElementStates.Visible, DataGridViewElementStates.None)
-            End While
-            Grid.EndEdit()
+            Dim visible = Grid.Columns.Cast(Of DataGridViewColumn)().Where(Function(gc) gc.Visible).OrderBy(Function(gc) gc.DisplayIndex)
+            Dim columns As List(Of DataGridViewColumn) = visible.ToList()
+            If Grid.CurrentCell IsNot Nothing Then columns = visible.SkipWhile(Function(gc) gc.Index <> Grid.CurrentCell.ColumnIndex).ToList()
             Dim lines() As String = Text.Replace(vbCrLf, vbLf).TrimEnd(CChar(vbLf)).Split(CChar(vbLf))
             For Each line As String In lines
                 Dim dr As DataRow
