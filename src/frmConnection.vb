@@ -74,7 +74,9 @@ Public Class frmConnection
                     sw.Close()
 
                     ConnectionSucceeded = True
-                    ' The flag is set before the click so the OK path sees the success.
+                    ' The flag is set before the click so the OK path sees the success; OK is
+                    ' enabled first, since a click on a disabled button does nothing.
+                    cmdOK.Enabled = True
                     cmdOK.PerformClick()
                 End If
             Else

@@ -340,6 +340,7 @@ Public Class MotifScoreTests
     <Fact>
     Public Sub ErrorDialog_ShowAndHideDetails_AndTheChoiceIsKept()
         Ui.Run(Sub()
+                   CloseTraceLog()
                    Dim Main As New frmMain
                    Ui.Expect(LogInAs("ann", "pw"))
                    Main.Show()

@@ -95,6 +95,18 @@ Public Module Ui
                End Sub
     End Function
 
+    ''' <summary>
+    ''' Closes the trace log an earlier main window of this test run opened, so the next one can
+    ''' write it again as a new start of the program does.
+    ''' </summary>
+    Public Sub CloseTraceLog()
+        Dim Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Static
+        Dim Listener As TraceListener = CType(GetType(frmMain).GetField("ROSTraceListener", Flags).GetValue(Nothing), TraceListener)
+        If Listener Is Nothing Then Return
+        Trace.Listeners.Remove(Listener)
+        Listener.Close()
+    End Sub
+
     ''' <summary>Answers the login dialog with a user name and password, and OK.</summary>
     Public Function LogInAs(ByVal UserName As String, ByVal Password As String) As Action(Of Form)
         Return Sub(f As Form)
