@@ -58,7 +58,12 @@ Namespace Globals
             Splash.Show()
             Application.DoEvents()
             m_Main = New frmMain
-            Application.Run(m_Main)
+            Try
+                Application.Run(m_Main)
+            Catch ex As ObjectDisposedException When m_Main.IsDisposed
+                ' Cancel at the login ends the program while the main window is still loading;
+                ' Mono's message loop then finds that window already disposed.
+            End Try
         End Sub
     End Module
 End Namespace

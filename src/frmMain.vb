@@ -151,6 +151,10 @@ Public Class frmMain
     End Sub
 
     Private Sub frmMain_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+        ' Application.Exit closes this window again under Mono, so it is called once only.
+        Static Exiting As Boolean
+        If Exiting Then Exit Sub
+        Exiting = True
         Application.Exit()
     End Sub
 
