@@ -156,9 +156,8 @@ Namespace FarPoint.Win.Spread
             Dim view As List(Of DataRowView) = sheet.Table.DefaultView.Cast(Of DataRowView)().Where(Function(v) Not v.IsNew).ToList()
             Dim row As Integer = 0
             If Grid.CurrentCell IsNot Nothing Then row = Grid.CurrentCell.RowIndex
-            Dim visible = Grid.Columns.Cast(Of DataGridViewColumn)().Where(Function(gc) gc.Visible).OrderBy(Function(gc) gc.DisplayIndex)
-            Dim columns As List(Of DataGridViewColumn) = visible.ToList()
-            If Grid.CurrentCell IsNot Nothing Then columns = visible.SkipWhile(Function(gc) gc.Index <> Grid.CurrentCell.ColumnIndex).ToList()
+            Dim columns As List(Of DataGridViewColumn) = sheet.VisibleColumns()
+            If Grid.CurrentCell IsNot Nothing Then columns = columns.SkipWhile(Function(gc) gc.Index <> Grid.CurrentCell.ColumnIndex).ToList()
             Dim lines() As String = Text.Replace(vbCrLf, vbLf).TrimEnd(CChar(vbLf)).Split(CChar(vbLf))
             For Each line As String In lines
                 Dim dr As DataRow
@@ -192,10 +191,7 @@ Namespace FarPoint.Win.Spread
                 For s As Integer = 0 To m_Sheets.Count - 1
                     Dim sheet As SheetView = m_Sheets(s)
                     Dim ws As ISheet = book.CreateSheet(sheet.SheetName)
-                    Dim columns As New List(Of DataGridViewColumn)
-                    For Each gc As DataGridViewColumn In sheet.Grid.Columns
-                        If gc.Visible Then columns.Add(gc)
-                    Next
+                    Dim columns As List(Of DataGridViewColumn) = sheet.VisibleColumns()
                     Dim header As IRow = ws.CreateRow(0)
                     For i As Integer = 0 To columns.Count - 1
                         header.CreateCell(i).SetCellValue(columns(i).HeaderText)

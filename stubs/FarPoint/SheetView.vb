@@ -1,6 +1,7 @@
 ' Stand-in for the FarPoint Spread grid (outside code that can't be had here): a sheet, shown as
 ' a DataGridView bound to the sheet's DataSource, and its columns.
 Imports System.ComponentModel
+Imports System.Linq
 Imports FarPoint.Win.Spread.CellType
 
 Namespace FarPoint.Win.Spread
@@ -134,7 +135,7 @@ Namespace FarPoint.Win.Spread
         Public ReadOnly DefaultStyle As New StyleInfo
         Public ReadOnly Columns As ColumnCollection
 
-        Friend Sub New(ByVal Sheet As SheetView)
+        Friend Sub New()
             Columns = New ColumnCollection(Nothing)
         End Sub
     End Class
@@ -178,8 +179,8 @@ Namespace FarPoint.Win.Spread
             m_DataSource = Nothing
             m_ColumnCount = 0
             m_Columns = New ColumnCollection(Me)
-            m_ColumnHeader = New HeaderInfo(Me)
-            m_RowHeader = New HeaderInfo(Me)
+            m_ColumnHeader = New HeaderInfo()
+            m_RowHeader = New HeaderInfo()
             m_DefaultStyle = New StyleInfo
             m_SheetCornerStyle = New StyleInfo
             AddHandler m_ColumnHeader.DefaultStyle.Changed, AddressOf ApplyStyles
@@ -307,6 +308,11 @@ Namespace FarPoint.Win.Spread
             gc.ReadOnly = c.Locked
             gc.SortMode = IIf(c.AllowAutoSort, DataGridViewColumnSortMode.Automatic, DataGridViewColumnSortMode.NotSortable)
         End Sub
+
+        ''' <summary>The grid's visible columns, in the order they are shown.</summary>
+        Friend Function VisibleColumns() As List(Of DataGridViewColumn)
+            Return Grid.Columns.Cast(Of DataGridViewColumn)().Where(Function(gc) gc.Visible).OrderBy(Function(gc) gc.DisplayIndex).ToList()
+        End Function
 
         ''' <summary>
         ''' Binds the grid again once the columns' fields have changed (on the next turn of the
