@@ -215,7 +215,9 @@ Public Class frmConnection
 
 
             If (MessageBox.Show("The Installer is ready! Do you want to Install the database now?. " & vbCrLf & "A seperate process will start. Wait for it to complete before attempting to Login.", "Confirm", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes) Then
-                pBatch = Process.Start(ApplicationPath & "Install.Bat")
+                ' The batch file is handed to the command interpreter, as the Windows shell does; Mono
+                ' starts only programs, not documents.
+                pBatch = Process.Start("cmd", "/c """ & ApplicationPath & "Install.Bat""")
                 ' This polls on the UI thread, so the dialog stays unresponsive until the batch
                 ' exits.
                 While Not (pBatch.HasExited)

@@ -127,30 +127,34 @@ Public Class LoginTests
     End Sub
 
     <Fact>
-    Public Sub InstallDatabase_RunsTheBatchFileIntoANewDatabaseWithTheSampleData()
+    Public Sub InstallDatabase_LeavesTheScriptsWhenMasterRefuses_ElseRunsTheBatchIntoANewDatabase()
         Db.Exec("DROP DATABASE IF EXISTS motifinst", "master")
         Dim Kept() As String = {"MotifObj.sql", "motif_data_header.sql", "motif_data.sql"}
         Dim Folder As String = Application.StartupPath
+        Dim Answer As Action(Of Form) = Sub(f As Form)
+                                            Ui.Controls(f).OfType(Of TextBox)().First().Text = "MotifInst"
+                                            Ui.Controls(f).OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = "OK").PerformClick()
+                                        End Sub
         For Each f As String In Kept
             File.Copy(Path.Combine(Folder, f), Path.Combine(Path.GetTempPath(), f), True)
         Next
         Try
+            Dim Result As DialogResult
             Ui.Run(Sub()
-                       Dim Dialog As frmConnection = Settings(Db.Password)
-                       Ui.Expect(Sub(f As Form)
-                                     Ui.Controls(f).OfType(Of TextBox)().First().Text = "MotifInst"
-                                     Ui.Controls(f).OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = "OK").PerformClick()
-                                 End Sub, Reply(DialogResult.Yes), Reply(DialogResult.OK))
+                       Dim Dialog As frmConnection = Settings("wrong")
+                       Ui.Expect(Answer, Reply(DialogResult.OK), Reply(DialogResult.OK))
                        Click(Dialog, "cmdInstallDatabase_Click")
+                       Assert.Contains("Unable to connect to the 'MASTER' database", LastSeen)
+                       Assert.Contains("[MOTIFINST]", File.ReadAllText(Path.Combine(Folder, "MotifDB.Sql")))
+                       Assert.Contains("motif_data_header.sql", File.ReadAllText(Path.Combine(Folder, "Install.Bat")))
+                       CType(Member(Dialog, "txtPassword"), TextBox).Text = Db.Password
+                       Ui.Expect(Answer, Reply(DialogResult.Yes), Reply(DialogResult.Yes))
+                       Click(Dialog, "cmdInstallDatabase_Click")
+                       Result = Dialog.DialogResult
                        Dialog.Dispose()
                    End Sub)
-            ' Mono 6.8 refuses to hand a file that exists but can't be run to xdg-open ("Access
-            ' denied"), so the batch file that Install Database wrote is run as the shell would.
-            Assert.Contains("Access denied", Ui.LastSeen)
-            Dim Shell As Process = Process.Start(New ProcessStartInfo("xdg-open", "Install.Bat") With {.UseShellExecute = False, .WorkingDirectory = Folder})
-            Shell.WaitForExit()
-            Assert.Equal(0, Shell.ExitCode)
-            File.WriteAllText(ApplicationGlobals.KeyFile, Db.ConnectionString("MOTIFINST"))
+            Assert.Equal(DialogResult.Yes, Result)
+            Assert.Contains("Initial Catalog=MOTIFINST;", File.ReadAllText(ApplicationGlobals.KeyFile))
             Assert.False(File.Exists(Path.Combine(Folder, "Install.Bat")))
             Assert.False(File.Exists(Path.Combine(Folder, "motif_data.sql")))
             Assert.Contains("Finished.", File.ReadAllText(Path.Combine(Folder, "motifinstall.log")))

@@ -1,6 +1,6 @@
 ' Stand-in for SQL Server and its tools, which can't be had here. "server" listens for TDS on
-' 127.0.0.1 and answers SQL Server Browser requests; "osql", "bcp" and "xdg-open" stand in for the
-' tools and the Windows shell that frmConnection's Install.Bat needs.
+' 127.0.0.1 and answers SQL Server Browser requests; "osql", "bcp" and "cmd" stand in for the
+' tools and the Windows command interpreter that frmConnection's Install.Bat needs.
 Imports System.Net
 Imports System.Net.Sockets
 Imports System.Threading
@@ -32,9 +32,9 @@ Public Module Program
             Case "server" : Serve() : Return 0
             Case "osql" : Return Tools.Osql(Rest, Environment.CurrentDirectory)
             Case "bcp" : Return Tools.Bcp(Rest, Environment.CurrentDirectory)
-            Case "xdg-open" : Return Tools.Shell(Rest)
+            Case "cmd" : Return Tools.Shell(Rest)
         End Select
-        Console.Error.WriteLine("usage: SqlServerStandIn server | osql ... | bcp ... | xdg-open FILE")
+        Console.Error.WriteLine("usage: SqlServerStandIn server | osql ... | bcp ... | cmd /c FILE.bat")
         Return 2
     End Function
 

@@ -1,5 +1,5 @@
-' Stand-in for the SQL Server tools that Install.Bat calls (osql, bcp) and for the Windows shell
-' that runs a .bat file (Mono hands a file it can't run to xdg-open).
+' Stand-in for the SQL Server tools that Install.Bat calls (osql, bcp) and for cmd, the Windows
+' command interpreter that runs a .bat file.
 Imports Npgsql
 
 Public Module Tools
@@ -176,16 +176,16 @@ Public Module Tools
     End Function
 
     ''' <summary>
-    ''' Runs a .bat file as cmd would, in the current folder: osql, bcp, del and Exit. Anything
-    ''' else is refused.
+    ''' cmd /c FILE.bat: runs the batch file's lines as cmd would, in the current folder: osql,
+    ''' bcp, del and Exit. Anything else is refused.
     ''' </summary>
     Public Function Shell(ByVal Args() As String) As Integer
-        If Args.Length = 0 OrElse Not Args(0).EndsWith(".bat", StringComparison.OrdinalIgnoreCase) Then
-            Console.Error.WriteLine("xdg-open stand-in: only .bat files can be run here.")
+        If Args.Length <> 2 OrElse Not Args(0).Equals("/c", StringComparison.OrdinalIgnoreCase) OrElse Not Args(1).EndsWith(".bat", StringComparison.OrdinalIgnoreCase) Then
+            Console.Error.WriteLine("cmd stand-in: only cmd /c FILE.bat can be run here.")
             Return 4
         End If
         Dim Folder As String = Environment.CurrentDirectory
-        For Each Line As String In File.ReadAllLines(Resolve(Folder, Args(0)))
+        For Each Line As String In File.ReadAllLines(Resolve(Folder, Args(1)))
             Dim Words As List(Of String) = SplitCommand(Line)
             If Words.Count = 0 Then Continue For
             Dim Rest() As String = Words.Skip(1).ToArray()
