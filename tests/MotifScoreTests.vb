@@ -245,23 +245,53 @@ Public Class MotifScoreTests
         Assert.Equal(0L, CLng(Db.Scalar("SELECT count(*) FROM post_1_score")))
     End Sub
 
+    ''' <summary>
+    ''' Shows a sheet and puts Text on the clipboard; returns where the first cell of the sheet's
+    ''' Row is on the screen.
+    ''' </summary>
+    Private Shared Function ShowSheet(ByVal Window As frmMotifScore, ByVal SheetIndex As Integer, ByVal Row As Integer, ByVal Text As String) As Drawing.Point
+        Grid(Window).ActiveSheetIndex = SheetIndex
+        Ui.Pump()
+        Clipboard.SetText(Text)
+        Dim Cell As Drawing.Rectangle = View(Window, SheetIndex).GetCellDisplayRectangle(0, Row, False)
+        Return View(Window, SheetIndex).PointToScreen(New Drawing.Point(Cell.X + Cell.Width \ 2, Cell.Y + Cell.Height \ 2))
+    End Function
+
+    ''' <summary>The grid that shows a sheet.</summary>
+    Private Shared Function View(ByVal Window As frmMotifScore, ByVal SheetIndex As Integer) As DataGridView
+        Return CType(Member(Grid(Window).Sheets(SheetIndex), "Grid"), DataGridView)
+    End Function
+
     <Fact>
-    Public Sub Paste_TwoTabSeparatedLinesFillTwoRowsOfAScoreSheet()
+    Public Sub Paste_CtrlVOverwritesAFilledSheetFromTheClickedRow_AndFillsAnEmptySheetWithThePastedRowsOnly()
         AddDataSet(1, "Set", 1, "N,P1,A,ACDE")
-        Db.Exec("INSERT INTO motif_1_score (m_header_id, user_id, code, position_1) VALUES (1, " & ApplicationGlobals.UserID & ", 'W', 9)")
+        Dim User As Integer = ApplicationGlobals.UserID
+        Db.Exec("INSERT INTO gapscoring_1 (m_header_id, user_id, gap, score) VALUES (1, " & User & ", 0, 1), (1, " & User & ", 1, 0.5)")
+        Dim Pasted As String = "0" & vbTab & "2.5" & vbCrLf & "3" & vbTab & "1" & vbCrLf
+        Dim Window As frmMotifScore = Nothing
+        Dim Gaps = Function(SheetIndex As Integer) Sheet(Window, SheetIndex).Rows.Cast(Of DataRow)().Select(Function(r) r("GAP") & ":" & r("SCORE")).ToArray()
+        Dim Cell As Drawing.Point
         Ui.Run(Sub()
-                   Dim Window As frmMotifScore = OpenWindow()
+                   Window = OpenWindow()
                    Refresh(Window, 1)
-                   Grid(Window).ActiveSheetIndex = 3
-                   Ui.Pump()
-                   Dim View As DataGridView = CType(Member(Grid(Window).Sheets(3), "Grid"), DataGridView)
-                   View.CurrentCell = View.Rows(0).Cells(0)
-                   Clipboard.SetText("A" & vbTab & "1" & vbTab & "2" & vbCrLf & "C" & vbTab & "3" & vbTab & "4" & vbCrLf)
-                   Member(View, "OnKeyDown", New KeyEventArgs(Keys.Control Or Keys.V))
-                   Assert.Equal({"A:1:2", "C:3:4"}, Sheet(Window, 3).Rows.Cast(Of DataRow).Select(Function(r) r("CODE") & ":" & r("POSITION_1") & ":" & r("POSITION_2")).ToArray())
+                   Cell = ShowSheet(Window, 7, 0, Pasted)
+               End Sub)
+        Ui.Press("mousemove " & Cell.X & " " & Cell.Y & " click 1 sleep 0.3 key ctrl+v")
+        Ui.Run(Sub()
+                   Assert.Equal({"0:2.5", "3:1"}, Gaps(7))
+                   Assert.False(View(Window, 7).IsCurrentCellInEditMode)
                    Assert.True(CBool(Member(Window, "DataChanged")))
+                   Cell = ShowSheet(Window, 9, 0, Pasted)
+               End Sub)
+        Ui.Press("mousemove " & Cell.X & " " & Cell.Y & " click 1 sleep 0.3 key ctrl+v")
+        Ui.Run(Sub()
+                   Assert.Equal({"0:2.5", "3:1"}, Gaps(9))
+                   Assert.False(View(Window, 9).IsCurrentCellInEditMode)
+                   Assert.Equal(DialogResult.Yes, Member(Window, "Save"))
                    Window.Dispose()
                End Sub)
+        Assert.Equal("0:2.5,3:1", String.Join(",", Db.Table("SELECT gap || ':' || score FROM gapscoring_1 ORDER BY gap").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
+        Assert.Equal("0:2.5,3:1", String.Join(",", Db.Table("SELECT gap || ':' || score FROM gapscoring_3 ORDER BY gap").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
     End Sub
 
     <Fact>

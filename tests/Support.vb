@@ -59,6 +59,17 @@ Public Module Ui
         Next
     End Sub
 
+    ''' <summary>
+    ''' Clicks and presses keys as a user does (xdotool's commands, under Xvfb), while the message
+    ''' loop runs, and gives the program half a second to take them.
+    ''' </summary>
+    Public Sub Press(ByVal Commands As String)
+        Using Xdotool As Process = Process.Start(New ProcessStartInfo("xdotool", Commands) With {.UseShellExecute = False})
+            Xdotool.WaitForExit()
+        End Using
+        Thread.Sleep(500)
+    End Sub
+
     ''' <summary>Closes the dialog with Result.</summary>
     Public Function Reply(ByVal Result As DialogResult) As Action(Of Form)
         Return Sub(f As Form) f.DialogResult = Result

@@ -1,10 +1,10 @@
 #!/bin/bash
 # Builds everything and runs the tests: installs what a clean machine lacks (Mono, Xvfb,
-# PostgreSQL), starts the SQL Server stand-in, runs xunit under Xvfb.
+# PostgreSQL, xdotool), starts the SQL Server stand-in, runs xunit under Xvfb.
 set -e
 cd "$(dirname "$0")/.."
 need=""
-for p in mono-complete xvfb xauth postgresql; do dpkg -s "$p" >/dev/null 2>&1 || need="$need $p"; done
+for p in mono-complete xvfb xauth xdotool postgresql; do dpkg -s "$p" >/dev/null 2>&1 || need="$need $p"; done
 if [ -n "$need" ]; then
   apt-get update -qq && DEBIAN_FRONTEND=noninteractive apt-get install -y -qq $need >/dev/null
 fi

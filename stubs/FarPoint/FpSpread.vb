@@ -95,7 +95,7 @@ Namespace FarPoint.Win.Spread
             AddHandler Sheet.Grid.CellValueChanged, AddressOf Grid_CellValueChanged
             AddHandler Sheet.Grid.CurrentCellDirtyStateChanged, AddressOf Grid_CurrentCellDirtyStateChanged
             AddHandler Sheet.Grid.CellContentClick, AddressOf Grid_CurrentCellDirtyStateChanged
-            AddHandler Sheet.Grid.KeyDown, AddressOf Grid_KeyDown
+            AddHandler Sheet.Grid.PasteKey, AddressOf Grid_PasteKey
             AddHandler Sheet.Grid.DataError, AddressOf Grid_DataError
             m_Tabs.TabPages.Add(page)
         End Sub
@@ -133,11 +133,8 @@ Namespace FarPoint.Win.Spread
             e.ThrowException = False
         End Sub
 
-        Private Sub Grid_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
-            If e.Control AndAlso e.KeyCode = Keys.V AndAlso Clipboard.ContainsText() Then
-                Paste(CType(sender, DataGridView), Clipboard.GetText())
-                e.Handled = True
-            End If
+        Private Sub Grid_PasteKey(ByVal sender As Object, ByVal e As EventArgs)
+            Paste(CType(sender, DataGridView), Clipboard.GetText())
         End Sub
 
         ''' <summary>
@@ -156,6 +153,12 @@ Namespace FarPoint.Win.Spread
             Dim view As List(Of DataRowView) = sheet.Table.DefaultView.Cast(Of DataRowView)().Where(Function(v) Not v.IsNew).ToList()
             Dim row As Integer = 0
             If Grid.CurrentCell IsNot Nothing Then row = Grid.CurrentCell.RowIndex
+            ' A click on Mono's new row adds a table row and ends it at once, with nothing typed in it,
+            ' before the row it edits: the paste starts at such rows, so only pasted rows are left.
+            While row > 0 AndAlso row <= view.Count AndAlso view(row - 1).Row.RowState = DataRowState.Added AndAlso _
+                sheet.Table.Columns.Cast(Of DataColumn)().All(Function(c) view(row - 1)(c.ColumnName).Equals(c.DefaultValue))
+                row -= 1
+            End While
             Dim columns As List(Of DataGridViewColumn) = sheet.VisibleColumns()
             If Grid.CurrentCell IsNot Nothing Then columns = columns.SkipWhile(Function(gc) gc.Index <> Grid.CurrentCell.ColumnIndex).ToList()
             Dim lines() As String = Text.Replace(vbCrLf, vbLf).TrimEnd(CChar(vbLf)).Split(CChar(vbLf))

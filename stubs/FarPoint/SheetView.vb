@@ -140,10 +140,41 @@ Namespace FarPoint.Win.Spread
         End Sub
     End Class
 
+    ''' <summary>
+    ''' A sheet's grid. Mono's grid hands Ctrl+V to a cell's editor before KeyDown is raised (it
+    ''' opens one for the V, and a click on the current cell opens one too), so Ctrl+V with text on
+    ''' the clipboard is taken here, where a key press starts its route, unless the editor holds
+    ''' typed text, which then takes the paste.
+    ''' </summary>
+    Friend Class SheetGrid
+        Inherits DataGridView
+
+        Friend Event PasteKey As EventHandler
+        Private m_Pasted As Boolean
+
+        Protected Overrides Function ProcessCmdKey(ByRef msg As Message, ByVal keyData As Keys) As Boolean
+            If keyData = (Keys.Control Or Keys.V) AndAlso Not IsCurrentCellDirty AndAlso Clipboard.ContainsText() Then
+                m_Pasted = True
+                RaiseEvent PasteKey(Me, EventArgs.Empty)
+                Return True
+            End If
+            Return MyBase.ProcessCmdKey(msg, keyData)
+        End Function
+
+        ''' <summary>Mono's grid opens a cell's editor on a key's release too: that of the V that pasted ends here.</summary>
+        Protected Overrides Function ProcessKeyEventArgs(ByRef m As Message) As Boolean
+            If m_Pasted AndAlso m.Msg = &H101 AndAlso m.WParam.ToInt32() = Keys.V Then
+                m_Pasted = False
+                Return True
+            End If
+            Return MyBase.ProcessKeyEventArgs(m)
+        End Function
+    End Class
+
     Public Class SheetView
         Implements ISupportInitialize
 
-        Friend ReadOnly Grid As New DataGridView
+        Friend ReadOnly Grid As New SheetGrid
         Friend Owner As FpSpread
         Private m_SheetName As String = ""
         Private m_DataSource As Object
