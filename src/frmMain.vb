@@ -106,7 +106,6 @@ Public Class frmMain
 
     Private Sub mnuExit_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuExit.Click
         Me.Close()
-        Application.Exit()
     End Sub
 
     Private Sub mnuMotifScore_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuMotifScore.Click
@@ -151,9 +150,10 @@ Public Class frmMain
     End Sub
 
     Private Sub frmMain_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
-        ' Application.Exit closes this window again under Mono, so it is called once only.
+        ' Application.Exit closes this window again under Mono, so it is called once only, and not
+        ' while an MDI child has cancelled the close.
         Static Exiting As Boolean
-        If Exiting Then Exit Sub
+        If Exiting Or e.Cancel Then Exit Sub
         Exiting = True
         Application.Exit()
     End Sub

@@ -2724,6 +2724,7 @@ Public Class frmMotifScore
                     Return Save()
 
                 Case DialogResult.No
+                    DataChanged = False
                     Return DialogResult.Yes
 
                 Case DialogResult.Cancel

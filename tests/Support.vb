@@ -61,14 +61,17 @@ Public Module Ui
 
     ''' <summary>
     ''' Clicks and presses keys as a user does (xdotool's commands, under Xvfb), while the message
-    ''' loop runs, and gives the program half a second to take them.
+    ''' loop runs, and gives the program half a second to take them. Returns what xdotool printed:
+    ''' the windows a search found, one a line.
     ''' </summary>
-    Public Sub Press(ByVal Commands As String)
-        Using Xdotool As Process = Process.Start(New ProcessStartInfo("xdotool", Commands) With {.UseShellExecute = False})
+    Public Function Press(ByVal Commands As String) As String
+        Using Xdotool As Process = Process.Start(New ProcessStartInfo("timeout", "60 xdotool " & Commands) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Dim Output As String = Xdotool.StandardOutput.ReadToEnd()
             Xdotool.WaitForExit()
+            Thread.Sleep(500)
+            Return Output
         End Using
-        Thread.Sleep(500)
-    End Sub
+    End Function
 
     ''' <summary>Closes the dialog with Result.</summary>
     Public Function Reply(ByVal Result As DialogResult) As Action(Of Form)
