@@ -246,14 +246,15 @@ Public Class MotifScoreTests
     End Sub
 
     ''' <summary>
-    ''' Shows a sheet and puts Text on the clipboard; returns where the first cell of the sheet's
-    ''' Row is on the screen.
+    ''' Shows a sheet; returns where the middle of a cell of the sheet is on the screen, or for a Row
+    ''' past the grid's last, that of the line so far below it.
     ''' </summary>
-    Private Shared Function ShowSheet(ByVal Window As frmMotifScore, ByVal SheetIndex As Integer, ByVal Row As Integer, ByVal Text As String) As Drawing.Point
+    Private Shared Function ShowSheet(ByVal Window As frmMotifScore, ByVal SheetIndex As Integer, ByVal Row As Integer, Optional ByVal Column As Integer = 0) As Drawing.Point
         Grid(Window).ActiveSheetIndex = SheetIndex
         Ui.Pump()
-        Clipboard.SetText(Text)
-        Dim Cell As Drawing.Rectangle = View(Window, SheetIndex).GetCellDisplayRectangle(0, Row, False)
+        Dim Rows As Integer = View(Window, SheetIndex).Rows.Count
+        Dim Cell As Drawing.Rectangle = View(Window, SheetIndex).GetCellDisplayRectangle(Column, Math.Min(Row, Rows - 1), False)
+        Cell.Offset(0, Cell.Height * Math.Max(0, Row - Rows + 1))
         Return View(Window, SheetIndex).PointToScreen(New Drawing.Point(Cell.X + Cell.Width \ 2, Cell.Y + Cell.Height \ 2))
     End Function
 
@@ -274,14 +275,15 @@ Public Class MotifScoreTests
         Ui.Run(Sub()
                    Window = OpenWindow()
                    Refresh(Window, 1)
-                   Cell = ShowSheet(Window, 7, 0, Pasted)
+                   Clipboard.SetText(Pasted)
+                   Cell = ShowSheet(Window, 7, 0)
                End Sub)
         Ui.Press("mousemove " & Cell.X & " " & Cell.Y & " click 1 sleep 0.3 key ctrl+v")
         Ui.Run(Sub()
                    Assert.Equal({"0:2.5", "3:1"}, Gaps(7))
                    Assert.False(View(Window, 7).IsCurrentCellInEditMode)
                    Assert.True(CBool(Member(Window, "DataChanged")))
-                   Cell = ShowSheet(Window, 9, 0, Pasted)
+                   Cell = ShowSheet(Window, 9, 0)
                End Sub)
         Ui.Press("mousemove " & Cell.X & " " & Cell.Y & " click 1 sleep 0.3 key ctrl+v")
         Ui.Run(Sub()
@@ -292,6 +294,37 @@ Public Class MotifScoreTests
                End Sub)
         Assert.Equal("0:2.5,3:1", String.Join(",", Db.Table("SELECT gap || ':' || score FROM gapscoring_1 ORDER BY gap").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
         Assert.Equal("0:2.5,3:1", String.Join(",", Db.Table("SELECT gap || ':' || score FROM gapscoring_3 ORDER BY gap").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
+    End Sub
+
+    <Fact>
+    Public Sub NewRow_TypedIntoAnEmptyScoreSheetIsSavedAlone_AndTheDataSheetOffersNone()
+        AddDataSet(1, "Set", 1, "N,P1,A,ACDE")
+        Dim Window As frmMotifScore = Nothing
+        Dim Cell As Drawing.Point
+        Ui.Run(Sub()
+                   Window = OpenWindow()
+                   Refresh(Window, 1)
+                   Cell = ShowSheet(Window, 3, 0)
+               End Sub)
+        Ui.Press("mousemove " & Cell.X & " " & Cell.Y & " click 1 sleep 0.3 type A")
+        Ui.Press("key Tab type 1")
+        Ui.Press("key Return")
+        Ui.Run(Sub()
+                   Assert.Equal({"A:1:0"}, Sheet(Window, 3).Rows.Cast(Of DataRow)().Select(Function(r) r("CODE") & ":" & r("POSITION_1") & ":" & r("POSITION_2")).ToArray())
+                   Cell = ShowSheet(Window, 0, 1, 1)
+               End Sub)
+        Ui.Press("mousemove " & Cell.X & " " & Cell.Y & " click 1")
+        Ui.Run(Sub()
+                   Assert.Equal(1, Sheet(Window, 0).Rows.Count)
+                   Window.SetBounds(0, 0, Screen.PrimaryScreen.Bounds.Width, Window.Height)
+                   Ui.Pump()
+                   Dim Save As Control = CType(Member(Window, "cmdSave"), Control)
+                   Cell = Save.PointToScreen(New Drawing.Point(Save.Width \ 2, Save.Height \ 2))
+               End Sub)
+        Ui.Press("mousemove " & Cell.X & " " & Cell.Y & " click 1")
+        Ui.Run(Sub() Window.Dispose())
+        Assert.Equal("A:1:0", String.Join(",", Db.Table("SELECT code || ':' || position_1 || ':' || position_2 FROM motif_1_score").Rows.Cast(Of DataRow)().Select(Function(r) r(0))))
+        Assert.Equal(1L, CLng(Db.Scalar("SELECT count(*) FROM motif_data")))
     End Sub
 
     <Fact>

@@ -153,12 +153,6 @@ Namespace FarPoint.Win.Spread
             Dim view As List(Of DataRowView) = sheet.Table.DefaultView.Cast(Of DataRowView)().Where(Function(v) Not v.IsNew).ToList()
             Dim row As Integer = 0
             If Grid.CurrentCell IsNot Nothing Then row = Grid.CurrentCell.RowIndex
-            ' A click on Mono's new row adds a table row and ends it at once, with nothing typed in it,
-            ' before the row it edits: the paste starts at such rows, so only pasted rows are left.
-            While row > 0 AndAlso row <= view.Count AndAlso view(row - 1).Row.RowState = DataRowState.Added AndAlso _
-                sheet.Table.Columns.Cast(Of DataColumn)().All(Function(c) view(row - 1)(c.ColumnName).Equals(c.DefaultValue))
-                row -= 1
-            End While
             Dim columns As List(Of DataGridViewColumn) = sheet.VisibleColumns()
             If Grid.CurrentCell IsNot Nothing Then columns = columns.SkipWhile(Function(gc) gc.Index <> Grid.CurrentCell.ColumnIndex).ToList()
             Dim lines() As String = Text.Replace(vbCrLf, vbLf).TrimEnd(CChar(vbLf)).Split(CChar(vbLf))

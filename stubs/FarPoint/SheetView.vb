@@ -151,6 +151,7 @@ Namespace FarPoint.Win.Spread
 
         Friend Event PasteKey As EventHandler
         Private m_Pasted As Boolean
+        Private m_AddColumn As Integer = -1
 
         Protected Overrides Function ProcessCmdKey(ByRef msg As Message, ByVal keyData As Keys) As Boolean
             If keyData = (Keys.Control Or Keys.V) AndAlso Not IsCurrentCellDirty AndAlso Clipboard.ContainsText() Then
@@ -168,6 +169,29 @@ Namespace FarPoint.Win.Spread
                 Return True
             End If
             Return MyBase.ProcessKeyEventArgs(m)
+        End Function
+
+        ''' <summary>
+        ''' Mono's grid takes its placeholder for the new row out before it adds a row to the bound
+        ''' list, and moving the current cell off it cancels that add and makes it add again: the
+        ''' second add ends the first, a row nobody filled. With no current cell there is nothing to
+        ''' move; the row's current cell is then set in the column the user went to.
+        ''' </summary>
+        Protected Overrides Sub OnUserAddedRow(ByVal e As DataGridViewRowEventArgs)
+            m_AddColumn = CurrentCellAddress.X
+            CurrentCell = Nothing
+            Try
+                MyBase.OnUserAddedRow(e)
+                If CurrentCell Is Nothing Then CurrentCell = Rows(NewRowIndex).Cells(m_AddColumn)
+            Finally
+                m_AddColumn = -1
+            End Try
+        End Sub
+
+        ''' <summary>While a row is added the grid sets its current cell in the first column; it goes to the user's.</summary>
+        Protected Overrides Function SetCurrentCellAddressCore(ByVal columnIndex As Integer, ByVal rowIndex As Integer, ByVal setAnchorCellAddress As Boolean, ByVal validateCurrentCell As Boolean, ByVal throughMouseClick As Boolean) As Boolean
+            If m_AddColumn >= 0 AndAlso rowIndex >= 0 Then columnIndex = m_AddColumn
+            Return MyBase.SetCurrentCellAddressCore(columnIndex, rowIndex, setAnchorCellAddress, validateCurrentCell, throughMouseClick)
         End Function
     End Class
 
@@ -198,7 +222,6 @@ Namespace FarPoint.Win.Spread
             With Grid
                 .Dock = DockStyle.Fill
                 .AutoGenerateColumns = False
-                .AllowUserToAddRows = True
                 .EnableHeadersVisualStyles = False
                 .ClipboardCopyMode = DataGridViewClipboardCopyMode.Disable
             End With
@@ -338,6 +361,9 @@ Namespace FarPoint.Win.Spread
             gc.Visible = c.Visible
             gc.ReadOnly = c.Locked
             gc.SortMode = IIf(c.AllowAutoSort, DataGridViewColumnSortMode.Automatic, DataGridViewColumnSortMode.NotSortable)
+            ' A row can be typed in only where a column takes typing; a sheet of locked columns and
+            ' check boxes shows just the rows it is given.
+            Grid.AllowUserToAddRows = Grid.Columns.Cast(Of DataGridViewColumn)().Any(Function(x) x.Visible AndAlso Not x.ReadOnly AndAlso TypeOf x Is DataGridViewTextBoxColumn)
         End Sub
 
         ''' <summary>The grid's visible columns, in the order they are shown.</summary>
