@@ -54,8 +54,8 @@ Public Class ComboBox
 
     ''' <summary>
     ''' The selection is cleared first, so a miss leaves nothing selected unless SelectFirstItem
-    ''' picks index 0 on a non-empty list. Every item must be a Utils.ComboItem or the loop cast
-    ''' throws.
+    ''' picks index 0 on a non-empty list. Returns the matched item's index, or -1 on a miss.
+    ''' Every item must be a Utils.ComboItem or the loop cast throws.
     ''' </summary>
     Public Function FindByValue(ByVal Value As String, Optional ByVal SelectFirstItem As Boolean = False) As Integer
         Dim intIndex As Integer
@@ -71,6 +71,7 @@ Public Class ComboBox
             End If
             intIndex += 1
         Next
+        FindByValue = cboItems.SelectedIndex
 
         If cboItems.SelectedIndex = -1 Then
             If SelectFirstItem Then
@@ -83,7 +84,7 @@ Public Class ComboBox
 
     ''' <summary>
     ''' Same as FindByValue but matches the display text DataItem, and a miss always leaves the
-    ''' selection cleared.
+    ''' selection cleared and returns -1.
     ''' </summary>
     Public Function FindByText(ByVal Text As String) As Integer
         Dim intIndex As Integer
@@ -97,6 +98,7 @@ Public Class ComboBox
             End If
             intIndex += 1
         Next
+        Return cboItems.SelectedIndex
     End Function
 
     ''' <summary>
@@ -143,7 +145,10 @@ Public Class ComboBox
                     ' Centers the text vertically within the item row.
                     sf.LineAlignment = StringAlignment.Center
                     'draw the text
-                    e.Graphics.DrawString(itemName, e.Font, New SolidBrush(e.ForeColor), rect, sf)
+                    Using Brush As New SolidBrush(e.ForeColor)
+                        e.Graphics.DrawString(itemName, e.Font, Brush, rect, sf)
+                    End Using
+                    sf.Dispose()
                 End If
             End If
         Catch excError As Exception

@@ -35,7 +35,7 @@ Public Class FolderBrowser
     Const BIF_BROWSEFORCOMPUTER As Short = 4096
     Const BIF_BROWSEFORPRINTER As Short = 8192
 
-    Const MAX_PATH As Short = 256
+    Const MAX_PATH As Short = 260
 
     ''' <summary>
     ''' Returns "" on cancel or error; errors are also reported through ShowError.

@@ -186,9 +186,9 @@ Public Class frmConnection
                 sw.WriteLine("bcp  """ & DatabaseName & ".dbo.motif_data_header"" in ""motif_data_header.sql"" -S """ & txtServerName.Text & """" & sPWD & " -n -e ""motif_data_header.log""")
             End If
             If (optNT.Checked) Then
-                sw.WriteLine("bcp  """ & DatabaseName & ".dbo.motif_data"" in ""motif_data.sql"" -S """ & txtServerName.Text & """ -T -n -e ""motif_data_header.log""")
+                sw.WriteLine("bcp  """ & DatabaseName & ".dbo.motif_data"" in ""motif_data.sql"" -S """ & txtServerName.Text & """ -T -n -e ""motif_data.log""")
             Else
-                sw.WriteLine("bcp  """ & DatabaseName & ".dbo.motif_data"" in ""motif_data.sql"" -S """ & txtServerName.Text & """" & sPWD & " -n -e ""motif_data_header.log""")
+                sw.WriteLine("bcp  """ & DatabaseName & ".dbo.motif_data"" in ""motif_data.sql"" -S """ & txtServerName.Text & """" & sPWD & " -n -e ""motif_data.log""")
             End If
 
             ' Outside the debugger the batch deletes the bundled data files and itself, so the
@@ -308,7 +308,8 @@ Public Class frmConnection
             Me.Cursor = Cursors.Default
             ShowError(ex, Nothing, Nothing, "")
         Finally
-            theConnection.Dispose()
+            ' Nothing when the connection string itself was refused.
+            If Not theConnection Is Nothing Then theConnection.Dispose()
         End Try
         Return bOpened
     End Function

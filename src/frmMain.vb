@@ -96,7 +96,8 @@ Public Class frmMain
 
         Finally
             If Splash Is Nothing = False Then Splash.Dispose()
-            ApplicationGlobals.StatusBar.Text = ""
+            ' Nothing when the log could not be opened, before the status bar was set.
+            If Not ApplicationGlobals.StatusBar Is Nothing Then ApplicationGlobals.StatusBar.Text = ""
         End Try
 
         Me.Cursor = Cursors.Default

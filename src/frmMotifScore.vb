@@ -112,7 +112,7 @@ Public Class frmMotifScore
 
     ''' <summary>
     ''' This is 0 until Refresh or a file load sets it. Save and Find Motif(s) use it as the data
-    ''' set ID.
+    ''' set ID, and the selected set while it is 0.
     ''' </summary>
     Private HeaderID As Integer
     Private Description As String
@@ -166,13 +166,12 @@ Public Class frmMotifScore
         If cboDataSet.SelectedIndex = -1 Then Exit Sub
 
         Me.Cursor = Cursors.WaitCursor
+        ' LoadData2 makes the selected set the save target once the grid shows it, so after a
+        ' failed load the set still shown stays the target.
         LoadData2(CInt(cboDataSet.SelectedItem.DataValue), _
             txtDescription.Text.Trim, _
             txtData.Text.Trim, _
             chkFlagged.Checked)
-        ' This is set after LoadData2, which reports its own errors. The selected set therefore
-        ' becomes the save target even when loading failed.
-        HeaderID = CInt(cboDataSet.SelectedItem.DataValue)
         Me.Cursor = Cursors.Default
 
         cmdSave.Enabled = (cboDataSet.SelectedIndex <> -1)
@@ -440,7 +439,7 @@ Public Class frmMotifScore
                     w = MyLine.Split(CChar(vbTab))
                     MaxLength = w.Length - 1
 
-                    If w.Length > 0 Then
+                    If MyLine <> "" Then
 
                         dr = MyScoreTable.NewRow
                         dr("CODE") = w(0).Trim()
@@ -472,6 +471,7 @@ Public Class frmMotifScore
             ShowError(ex, Nothing, Nothing, "")
         Finally
             StatusBar.Text = ""
+            If Not sr Is Nothing Then sr.Close()
         End Try
 
     End Sub
@@ -516,7 +516,7 @@ Public Class frmMotifScore
                     w = MyLine.Split(CChar(vbTab))
                     MaxLength = w.Length - 1
 
-                    If w.Length > 0 Then
+                    If MyLine <> "" Then
 
                         dr = MyScoreTable.NewRow
                         dr("CODE") = w(0).Trim()
@@ -544,6 +544,7 @@ Public Class frmMotifScore
             ShowError(ex, Nothing, Nothing, "")
         Finally
             StatusBar.Text = ""
+            If Not sr Is Nothing Then sr.Close()
         End Try
 
     End Sub
@@ -588,7 +589,7 @@ Public Class frmMotifScore
                     w = MyLine.Split(CChar(vbTab))
                     MaxLength = w.Length - 1
 
-                    If w.Length > 0 Then
+                    If MyLine <> "" Then
 
                         dr = MyScoreTable.NewRow
                         dr("CODE") = w(0).Trim()
@@ -616,6 +617,7 @@ Public Class frmMotifScore
             ShowError(ex, Nothing, Nothing, "")
         Finally
             StatusBar.Text = ""
+            If Not sr Is Nothing Then sr.Close()
         End Try
 
     End Sub
@@ -660,7 +662,7 @@ Public Class frmMotifScore
                     w = MyLine.Split(CChar(vbTab))
                     MaxLength = w.Length - 1
 
-                    If w.Length > 0 Then
+                    If MyLine <> "" Then
 
                         dr = MyScoreTable.NewRow
                         dr("CODE") = w(0).Trim()
@@ -688,6 +690,7 @@ Public Class frmMotifScore
             ShowError(ex, Nothing, Nothing, "")
         Finally
             StatusBar.Text = ""
+            If Not sr Is Nothing Then sr.Close()
         End Try
 
     End Sub
@@ -823,7 +826,8 @@ Public Class frmMotifScore
                 cboDataSet.SuppressSelectedIndexChanged = False
             End If
 
-            If cboDataSet.Items.Count > 0 Then
+            ' The first set is chosen only when no earlier choice was found again.
+            If cboDataSet.SelectedIndex = -1 AndAlso cboDataSet.Items.Count > 0 Then
                 cboDataSet.SelectedIndex = 0
             End If
 
@@ -1040,6 +1044,11 @@ Public Class frmMotifScore
             ' for each range.
             For Each drPositions As DataRow In dtBreakup.Rows
 
+                ' Each range starts empty, so each file holds its own range only.
+                dtMotifData.Clear()
+                dtMotif.Clear()
+                dtTopOneMotif.Clear()
+
                 dt = Gateway.GetMotifData(inHeaderID, Description, Data, _
                     Flagged, CInt(drPositions("START_ID")), CInt(drPositions("END_ID")))
 
@@ -1152,6 +1161,7 @@ Public Class frmMotifScore
                 ' now holds.
                 InitGrid(dtMotif, dtTopOneMotif, dtMotifData, dtMotif1Score, dtPostMotifScore1, _
                     dtMotif2Score, dtMotif3Score, dtGapScoring1, dtGapScoring2, dtGapScoring3)
+                HeaderID = inHeaderID
 
                 If ExportIntoMultipleFiles Then
 
@@ -1256,6 +1266,9 @@ Public Class frmMotifScore
             ' transSaved marks the transaction as open. It is cleared straight after the commit,
             ' so a later error does not try to roll back.
             transSaved = True
+
+            ' Before any Refresh the scores belong to the selected set, as Find Motif(s) takes it.
+            If HeaderID = 0 AndAlso cboDataSet.SelectedIndex <> -1 Then HeaderID = CInt(cboDataSet.SelectedItem.DataValue)
 
             'Delete Motif Score
             Gateway.DeleteMotifScores(HeaderID, UserID)
@@ -2551,7 +2564,7 @@ Public Class frmMotifScore
                                     ' pieces cover characters 0-7000, 6980-14000 and 13980-15000.
                                     For currentLoop As Integer = 0 To totalLoops
 
-                                        loopID += currentLoop
+                                        loopID = currentLoop + 1
 
 
                                         ' Only the first piece starts on its block boundary. Later
@@ -2643,7 +2656,7 @@ Public Class frmMotifScore
 
                     For currentLoop As Integer = 0 To totalLoops
 
-                        loopID += currentLoop
+                        loopID = currentLoop + 1
 
 
                         If loopID > 1 Then
@@ -2676,8 +2689,9 @@ Public Class frmMotifScore
             ' at 0, as cmdNew_Click set it.
             Me.HeaderID = HeaderID
 
-            Me.cboDataSet.FindByValue(CStr(Me.HeaderID), True)
+            ' The list is refilled first, so that it holds the new set to select.
             FillMotifDataHeaders()
+            Me.cboDataSet.FindByValue(CStr(Me.HeaderID), True)
 
         Catch ex As Exception
 
@@ -2693,6 +2707,7 @@ Public Class frmMotifScore
 
             StatusBar.Text = ""
 
+            If Not sr Is Nothing Then sr.Close()
             sr = Nothing
 
             MyDataTable.Dispose()
@@ -2799,7 +2814,7 @@ Public Class frmMotifScore
 
                     w = MyLine.Split(CChar(vbTab))
 
-                    If w.Length > 0 Then
+                    If MyLine <> "" Then
 
                         dr = MyScoreTable.NewRow
                         dr("GAP") = w(0).Trim()
@@ -2824,6 +2839,7 @@ Public Class frmMotifScore
             ShowError(ex, Nothing, Nothing, "")
         Finally
             StatusBar.Text = ""
+            If Not sr Is Nothing Then sr.Close()
         End Try
 
     End Sub

@@ -50,20 +50,20 @@ Public Class frmProcess
 
     Private Sub tmrProgress_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles tmrProgress.Tick
         Dim Running As Boolean = False
-        Dim Failed As Boolean = False
+        Dim Failed As myThread = Nothing
 
         For Each i As Integer In m_Threads
             Dim Worker As myThread = CType(m_Threads.d(i), myThread)
             If Worker.workerThread.IsAlive Then Running = True
-            If Worker.ProcessStatus = Constants.ProcessStatus.Failed Then Failed = True
+            If Worker.ProcessStatus = Constants.ProcessStatus.Failed Then Failed = Worker
         Next
 
         ShowProgress()
 
         If Running Then Exit Sub
         tmrProgress.Stop()
-        If Failed Then
-            MessageBox.Show(CType(m_Threads.d(0), myThread).ProcessingError, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+        If Failed IsNot Nothing Then
+            MessageBox.Show(Failed.ProcessingError, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
             Me.DialogResult = DialogResult.No
         Else
             Me.DialogResult = DialogResult.Yes

@@ -6,11 +6,10 @@ Public Class myThread
     Public workerThread As System.Threading.Thread = Nothing
     Private m_ThreadID As Integer = Nothing
     ''' <summary>
-    ''' These are Shared, so every instance reports the status and error of whichever worker set
-    ''' them last.
+    ''' Each worker keeps its own status and error.
     ''' </summary>
-    Private Shared m_ProcessStatus As Constants.ProcessStatus = Constants.ProcessStatus.Suspended
-    Private Shared strError As String = ""
+    Private m_ProcessStatus As Constants.ProcessStatus = Constants.ProcessStatus.Suspended
+    Private strError As String = ""
 
     Public Sub New()
 
@@ -62,20 +61,31 @@ Public Class myThread
             'Close shared connection
             myData.CloseSharedConnection()
 
-            StatusBar.Text = "Motif has been updated..."
+            ShowStatus("Motif has been updated...")
 
             m_ProcessStatus = Constants.ProcessStatus.Success
         Catch ex As Exception
             m_ProcessStatus = Constants.ProcessStatus.Failed
-            ' Messages are appended with no separator and are never cleared, so text from
-            ' earlier failures stays.
-            strError = strError & ex.Message
+            strError = ex.Message
+            ' Only a failure clears the text, so the success text stays to be seen.
+            ShowStatus("")
         Finally
-            ' This runs on success as well, so the success text is replaced straight away.
-            StatusBar.Text = ""
             myData.Dispose()
             myData = Nothing
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' The status bar belongs to the main window's thread, so a worker hands the text to that
+    ''' thread rather than setting it from its own.
+    ''' </summary>
+    Private Shared Sub ShowStatus(ByVal Text As String)
+        Dim Bar As Control = StatusBar.Parent
+        If Bar Is Nothing OrElse Not Bar.InvokeRequired Then
+            StatusBar.Text = Text
+        Else
+            Bar.BeginInvoke(New MethodInvoker(Sub() StatusBar.Text = Text))
+        End If
     End Sub
 
     ReadOnly Property ProcessStatus() As Constants.ProcessStatus

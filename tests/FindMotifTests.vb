@@ -77,6 +77,47 @@ Public Class FindMotifTests
     End Sub
 
     <Fact>
+    Public Sub Workers_EachReportTheirOwnOutcome_AndSetTheStatusTextOnTheWindowsThread()
+        Dim Gateway As New MData
+        Gateway.ALLOCATE_MOTIF_PER_THREAD(1, False, m_User, 1)
+        Gateway.Dispose()
+        ApplicationGlobals.HeaderID = 1
+        ApplicationGlobals.ProcessFlagged = False
+        Ui.Run(Sub()
+                   Dim Bar As New StatusBar
+                   Bar.Panels.Add("")
+                   Bar.CreateControl()
+                   ApplicationGlobals.StatusBar = Bar.Panels(0)
+                   ' As under a debugger: a control touched from another thread throws.
+                   Dim Checked As Boolean = Control.CheckForIllegalCrossThreadCalls
+                   Control.CheckForIllegalCrossThreadCalls = True
+                   Try
+                       Dim RunWorker = Function() As myThread
+                                           Dim Worker As New myThread(1)
+                                           Dim t As New Threading.Thread(AddressOf Worker.StartMotifCalculation)
+                                           t.Start()
+                                           t.Join()
+                                           Return Worker
+                                       End Function
+                       File.WriteAllText(ApplicationGlobals.KeyFile, Db.ConnectionString().Replace(Db.Password, "wrong"))
+                       Dim Refused As myThread = RunWorker()
+                       File.WriteAllText(ApplicationGlobals.KeyFile, Db.ConnectionString())
+                       Dim Done As myThread = RunWorker()
+                       Ui.Pump()
+                       Assert.Equal(Constants.ProcessStatus.Failed, Refused.ProcessStatus)
+                       Assert.NotEqual("", Refused.ProcessingError)
+                       Assert.Equal(Constants.ProcessStatus.Success, Done.ProcessStatus)
+                       Assert.Equal("", Done.ProcessingError)
+                       Assert.Equal("Motif has been updated...", Bar.Panels(0).Text)
+                   Finally
+                       Control.CheckForIllegalCrossThreadCalls = Checked
+                       Bar.Dispose()
+                   End Try
+               End Sub)
+        Assert.Equal(5L, CLng(Db.Scalar("SELECT count(*) FROM motif")))
+    End Sub
+
+    <Fact>
     Public Sub FindMotif_WithNoRowToDoSaysSo()
         Db.Exec("UPDATE motif_data SET flagged = 'N'")
         ApplicationGlobals.HeaderID = 1

@@ -50,8 +50,18 @@ Public Class MotifScoreTests
                    Dim Window As frmMotifScore = OpenWindow()
                    Dim Combo As MotifScore.ComboBox = CType(Member(Window, "cboDataSet"), MotifScore.ComboBox)
                    Assert.Equal({"First [1]", "Second [2]"}, Combo.Items.Cast(Of Object).Select(Function(i) i.ToString()).OrderBy(Function(s) s).ToArray())
+                   For Each Item As Utils.ComboItem In Combo.Items
+                       Assert.Same(Item, Combo.Items(Combo.FindByValue(Item.DataValue)))
+                       Assert.Same(Item, Combo.Items(Combo.FindByText(Item.DataItem)))
+                   Next
+                   Assert.Equal(-1, Combo.FindByValue("9", True))
+                   Assert.Equal(0, Combo.SelectedIndex)
                    Window.Dispose()
                End Sub)
+        Dim Items As New Utils.ComboItems
+        Items.Add("First", "1")
+        Items.Add("Second", "2")
+        Assert.Equal({"1", "2"}, Items.Cast(Of Utils.ComboItem).Select(Function(i) i.DataValue).ToArray())
     End Sub
 
     <Fact>
@@ -226,7 +236,14 @@ Public Class MotifScoreTests
                    Sheet(Window, 3).Rows.Add("A", 1.5)
                    Sheet(Window, 7).Rows.Add(2, 0.25)
                    Sheet(Window, 7).Rows.Add(3, 0)
-                   Assert.Equal(DialogResult.Yes, Member(Window, "Save"))
+                   ' A culture that writes 1,5 saves the same numbers.
+                   Dim Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+                   Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+                   Try
+                       Assert.Equal(DialogResult.Yes, Member(Window, "Save"))
+                   Finally
+                       Threading.Thread.CurrentThread.CurrentCulture = Culture
+                   End Try
                    Refresh(Window, 1)
                    Assert.Equal(1.5, CDbl(Sheet(Window, 3).Rows(0)("POSITION_1")))
                    Assert.Equal({"2=0.25"}, Sheet(Window, 7).Rows.Cast(Of DataRow).Select(Function(r) r("GAP") & "=" & r("SCORE")).ToArray())
@@ -243,6 +260,28 @@ Public Class MotifScoreTests
         Assert.Equal(2L, CLng(Db.Scalar("SELECT count(*) FROM motif_data WHERE flagged = 'Y'")))
         Assert.Equal(1L, CLng(Db.Scalar("SELECT count(*) FROM motif_1_score")))
         Assert.Equal(0L, CLng(Db.Scalar("SELECT count(*) FROM post_1_score")))
+    End Sub
+
+    <Fact>
+    Public Sub Save_BeforeAnyRefreshOrAfterAFailedOne_WritesToTheSetTheScoresBelongTo()
+        AddDataSet(1, "First", 1, "N,P1,A,ACDE")
+        AddDataSet(2, "Second", 2, "N,P2,B,ACDE")
+        Ui.Run(Sub()
+                   Dim Window As frmMotifScore = OpenWindow()
+                   CType(Member(Window, "cboDataSet"), MotifScore.ComboBox).FindByValue("1")
+                   Sheet(Window, 3).Rows.Add("A", 1.5)
+                   Assert.Equal(DialogResult.Yes, Member(Window, "Save"))
+                   Refresh(Window, 1)
+                   Assert.Equal(1, Sheet(Window, 3).Rows.Count)
+                   ' The server refuses the next Refresh, so the grid still shows the first set.
+                   File.WriteAllText(ApplicationGlobals.KeyFile, Db.ConnectionString().Replace(Db.Password, "wrong"))
+                   Ui.Expect(Reply(DialogResult.OK))
+                   Refresh(Window, 2)
+                   File.WriteAllText(ApplicationGlobals.KeyFile, Db.ConnectionString())
+                   Assert.Equal(DialogResult.Yes, Member(Window, "Save"))
+                   Window.Dispose()
+               End Sub)
+        Assert.Equal({"1:A"}, Db.Table("SELECT m_header_id, code FROM motif_1_score").Rows.Cast(Of DataRow).Select(Function(r) r(0) & ":" & r(1)).ToArray())
     End Sub
 
     ''' <summary>

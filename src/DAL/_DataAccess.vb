@@ -213,9 +213,14 @@ Namespace DAL
         Private Disposed As Boolean
         Public Overloads Sub Dispose() Implements System.IDisposable.Dispose
             ' Any transaction still open is rolled back, so work that was not committed is
-            ' discarded.
+            ' discarded. A failed rollback (a broken connection) is logged, and the connection is
+            ' still released below.
             If bolInTransaction Then
-                myTrans.Rollback()
+                Try
+                    myTrans.Rollback()
+                Catch ex As Exception
+                    CommonRoutines.LogError(ex, EventLogEntryType.Error, "Error while Disposing DataAccess Object")
+                End Try
             End If
             If Not myDA Is Nothing Then
                 myDA.Dispose()
@@ -227,7 +232,7 @@ Namespace DAL
 
             Catch ex As Exception
                 ' A failed Close is logged, and the connection is still disposed.
-                CommonRoutines.LogError(ex, "Error while Disposing DataAccess Object", "")
+                CommonRoutines.LogError(ex, EventLogEntryType.Error, "Error while Disposing DataAccess Object")
                 dbConn.Dispose()
                 GC.Collect()
             End Try

@@ -53,8 +53,7 @@ Namespace Utils
             End Get
         End Property
         ''' <summary>
-        ''' The enumerator's Current is the index, so For Each over ComboItems yields 0, 1, 2 and so
-        ''' on, not ComboItem objects; read entries through Items(index).
+        ''' For Each over ComboItems yields the ComboItem objects in the order they were added.
         ''' </summary>
         Function GetEnumerator() As System.Collections.IEnumerator _
         Implements System.Collections.IEnumerable.GetEnumerator
@@ -80,7 +79,7 @@ Namespace Utils
         '''========================================================
         Public ReadOnly Property Current() As Object Implements System.Collections.IEnumerator.Current
             Get
-                Return m_Position
+                Return m_Items(m_Position)
             End Get
         End Property
         '''=======================================================

@@ -95,6 +95,7 @@ Module CommonRoutines
         Catch excError As Exception
             MessageBox.Show(Ex.Message, "Fatal Exception", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
+            objErrMsg.Dispose()
             objErrMsg = Nothing
         End Try
     End Sub
