@@ -123,7 +123,7 @@ Public Class frmMotifScore
     ''' </summary>
     Private DataChanged As Boolean
 
-    Private Sub frmMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) _
+    Private Sub frmMotifScore_Load(ByVal sender As Object, ByVal e As System.EventArgs) _
         Handles MyBase.Load
 
         Me.Cursor = Cursors.Hand
@@ -887,7 +887,7 @@ Public Class frmMotifScore
 
             ' The cut-off sits below the 65,536 rows an .xls worksheet can hold. Answering No
             ' keeps the single-pass load into the grid.
-            If PosCount >= 65000 Then
+            If PosCount >= Constants.Settings.MAX_EXCEL_ROW_COUNT Then
                 If MessageBox.Show("You are trying to view " & CStr(PosCount) & " record(s) which will slow down the system. Do you wish to Export this data to Excel instead? " & vbCrLf & "If you choose Yes, the data will be Exported into multiple Excel file(s)!", "Confirm Action", MessageBoxButtons.YesNo, _
                     MessageBoxIcon.Question) = DialogResult.Yes Then
 
@@ -1112,7 +1112,7 @@ Public Class frmMotifScore
 
                     ' Every row goes to the Top 10 sheet, and rows ranked 1 are copied to the Top
                     ' 1 sheet as well.
-                    If CheckNullReturnInteger(drMotif("RANK")) = CDbl("1") Then
+                    If CheckNullReturnInteger(drMotif("RANK")) = 1 Then
 
                         dr = dtTopOneMotif.NewRow()
                         dr("ID") = drMotif("ID")
