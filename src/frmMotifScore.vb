@@ -767,7 +767,7 @@ Public Class frmMotifScore
     ''' Returns the Temp folder under the application folder, with a trailing backslash, creating it
     ''' first if needed.
     ''' </summary>
-    Private Function Path() As String
+    Private Function TempPath() As String
 
         Dim sPath As String
 
@@ -802,14 +802,14 @@ Public Class frmMotifScore
     Private Sub FillMotifDataHeaders()
 
         Dim dt As DataTable
-        Dim CodeID As Integer
+        Dim SelectedID As Integer
         Dim dr As DataRow
         Dim Gateway As New MData
 
         Try
 
             If cboDataSet.SelectedIndex <> -1 Then
-                CodeID = CInt(cboDataSet.SelectedItem.DataValue)
+                SelectedID = CInt(cboDataSet.SelectedItem.DataValue)
             End If
 
             dt = Gateway.GetMotifDataHeader()
@@ -819,10 +819,10 @@ Public Class frmMotifScore
                 cboDataSet.Items.Add(New Utils.MotifHeadeComboItem(CStr(dr("DESCRIPTION")), CInt(dr("HEADER_ID")), Nothing))
             Next
 
-            If CodeID > 0 Then
+            If SelectedID > 0 Then
                 ' Suppressed so that reselecting does not raise SelectedIndexChanged handlers.
                 cboDataSet.SuppressSelectedIndexChanged = True
-                cboDataSet.FindByValue(CStr(CodeID), False)
+                cboDataSet.FindByValue(CStr(SelectedID), False)
                 cboDataSet.SuppressSelectedIndexChanged = False
             End If
 
@@ -852,7 +852,6 @@ Public Class frmMotifScore
     Private Sub LoadData2(ByVal inHeaderID As Integer, ByVal Description As String, _
         ByVal Data As String, ByVal Flagged As Boolean)
 
-        Dim UseDefaultFileName4MultipleFiles As Boolean
         Dim ExportIntoMultipleFiles As Boolean
         Dim dt As DataTable
         Dim Gateway As New MData
@@ -903,7 +902,6 @@ Public Class frmMotifScore
                             sTmp.Append("\")
                         End If
 
-                        UseDefaultFileName4MultipleFiles = True
                         ExportIntoMultipleFiles = True
 
                         ' Each stored START_ID/END_ID range is loaded, shown and exported as its
@@ -1196,7 +1194,7 @@ Public Class frmMotifScore
     ''' </summary>
     Private Function Save() As DialogResult
 
-        Dim transSaved As Boolean
+        Dim TransactionOpen As Boolean
         Dim dt As New MotifData
         Dim Motif1 As New Motif1Score
         Dim Post1 As New PostMotif1Score
@@ -1263,9 +1261,9 @@ Public Class frmMotifScore
             Gateway.BeginTransaction()
 
 
-            ' transSaved marks the transaction as open. It is cleared straight after the commit,
-            ' so a later error does not try to roll back.
-            transSaved = True
+            ' TransactionOpen is cleared straight after the commit, so a later error does not try
+            ' to roll back.
+            TransactionOpen = True
 
             ' Before any Refresh the scores belong to the selected set, as Find Motif(s) takes it.
             If HeaderID = 0 AndAlso cboDataSet.SelectedIndex <> -1 Then HeaderID = CInt(cboDataSet.SelectedItem.DataValue)
@@ -1475,7 +1473,7 @@ Public Class frmMotifScore
             Next
 
             Gateway.CommitTransaction()
-            transSaved = False
+            TransactionOpen = False
 
             Gateway.CloseSharedConnection()
 
@@ -1489,8 +1487,8 @@ Public Class frmMotifScore
 
             Me.Cursor = Cursors.Default
 
-            ' No rollback is attempted once transSaved is False, that is, after the commit.
-            If transSaved Then
+            ' No rollback is attempted once TransactionOpen is False, that is, after the commit.
+            If TransactionOpen Then
                 Gateway.RollbackTransaction()
             End If
 
@@ -1531,7 +1529,7 @@ Public Class frmMotifScore
         Optional ByRef dtGapScore2 As GapScore = Nothing, _
         Optional ByRef dtGapScore3 As GapScore = Nothing)
 
-        Dim ckRemove As New FarPoint.Win.Spread.CellType.CheckBoxCellType
+        Dim ckFlagged As New FarPoint.Win.Spread.CellType.CheckBoxCellType
 
         If IsNothing(dtMotif) Then dtMotif = New Motif
         If IsNothing(dtTopOneMotif) Then dtTopOneMotif = New Motif
@@ -1645,7 +1643,7 @@ Public Class frmMotifScore
                 ' row.
                 .Locked = False
                 .AllowAutoSort = False
-                .CellType = ckRemove
+                .CellType = ckFlagged
 
             End With
 
@@ -1704,7 +1702,7 @@ Public Class frmMotifScore
                 ' Flags are read-only on the result sheets; they are edited on the Data sheet.
                 .Locked = True
                 .AllowAutoSort = False
-                .CellType = ckRemove
+                .CellType = ckFlagged
 
             End With
 
@@ -1947,7 +1945,7 @@ Public Class frmMotifScore
                 .Width = 30
                 .Locked = True
                 .AllowAutoSort = False
-                .CellType = ckRemove
+                .CellType = ckFlagged
 
             End With
 
@@ -2403,44 +2401,44 @@ Public Class frmMotifScore
 
         ' dgData.Left doubles as the margin. With the designed 4 pixels on a form 1058 wide, Close
         ' sits at 1058 - 75 - 8 = 975 and the grid is 1058 - 12 = 1046 wide.
-        Dim iTop As Integer = dgData.Left
-        Dim iOffset4Controls5 As Integer = 40
+        Dim iMargin As Integer = dgData.Left
+        Dim iButtonRowOffset As Integer = 40
 
         ' The button row sits 40 pixels above the bottom edge, measured on the form's outer
         ' height.
-        cmdClose.Top = Me.Height - cmdClose.Height - iOffset4Controls5
-        cmdClose.Left = Me.Width - cmdClose.Width - (iTop * iOffset2)
+        cmdClose.Top = Me.Height - cmdClose.Height - iButtonRowOffset
+        cmdClose.Left = Me.Width - cmdClose.Width - (iMargin * iOffset2)
 
         cmdSave.Top = cmdClose.Top
-        cmdSave.Left = cmdClose.Left - cmdSave.Width - iTop
+        cmdSave.Left = cmdClose.Left - cmdSave.Width - iMargin
 
         cmdNew.Top = cmdClose.Top
-        cmdNew.Left = cmdSave.Left - cmdNew.Width - iTop
+        cmdNew.Left = cmdSave.Left - cmdNew.Width - iMargin
 
         'Find Motif(s)
         cmdFindMotif.Top = cmdClose.Top
         ' cmdFindMotif keeps its designed Left; only its Top follows the button row.
         chkProcessFlagged.Top = cmdFindMotif.Top
-        chkProcessFlagged.Left = cmdFindMotif.Left + cmdFindMotif.Width + iTop
+        chkProcessFlagged.Left = cmdFindMotif.Left + cmdFindMotif.Width + iMargin
 
         With dgData
-            .Width = Me.Width - iTop * 3
+            .Width = Me.Width - iMargin * 3
             ' The grid fills the space down to the button row, less one margin.
-            .Height = cmdClose.Top - .Top - iTop
+            .Height = cmdClose.Top - .Top - iMargin
         End With
 
     End Sub
 
     Private Sub LoadMotifData(ByVal DataFileName As String)
 
-        Dim hasError As Boolean
+        Dim TransactionOpen As Boolean
         ' This local hides the form's HeaderID. The form's value is updated only after a
         ' successful commit.
         Dim HeaderID As Integer
         Dim CurrentSeqID As Long
         Dim MaxIDCount As Integer
         Dim txtBreaks() As String
-        Dim MyDataTable As New MData
+        Dim Gateway As New MData
 
         Dim MyMotifDataTable As New MotifData
         Dim MyMotifTable As New Motif
@@ -2448,7 +2446,6 @@ Public Class frmMotifScore
         Dim MyScoreTable2 As New Motif2Score
         Dim MyGapScoreTable2 As New GapScore
         Dim MyScoreTable3 As New Motif3Score
-        Dim MyEmptyDataTable As New MotifData
         Dim MyTopOneMotifTable As New Motif
         Dim MyScoreTable1 As New Motif1Score
         Dim MyPostOneMotifTable As New PostMotif1Score
@@ -2472,24 +2469,23 @@ Public Class frmMotifScore
 
             ' The header and all sequences of the new set are written inside one transaction, so a
             ' failure rolls them back together.
-            MyDataTable.OpenSharedConnection()
+            Gateway.OpenSharedConnection()
 
-            MyDataTable.BeginTransaction()
+            Gateway.BeginTransaction()
 
-            MyDataTable.DisableMotifDataIdentity()
+            Gateway.DisableMotifDataIdentity()
 
-            ' hasError marks the transaction as open. The Catch rolls back only while this is
-            ' True, that is, before the commit.
-            hasError = True
+            ' The Catch rolls back only while TransactionOpen is True, that is, before the commit.
+            TransactionOpen = True
 
             ' The value returned here is used directly as the new header's ID; no increment is
             ' applied in this method.
-            HeaderID = MyDataTable.GetMaxMotifDataHeaderID()
+            HeaderID = Gateway.GetMaxMotifDataHeaderID()
 
-            MyDataTable.InsertMDataHeader(HeaderID, Description)
+            Gateway.InsertMDataHeader(HeaderID, Description)
             ' Sequence IDs are assigned here, each record taking the stored maximum plus one. The
             ' identity is switched off above so these explicit IDs can be inserted.
-            CurrentSeqID = MyDataTable.GetMaxMotifDataID
+            CurrentSeqID = Gateway.GetMaxMotifDataID
 
             'Insert Sequence
             sr = New StreamReader(DataFileName)
@@ -2576,7 +2572,7 @@ Public Class frmMotifScore
                                             startLoop = 20
                                         End If
 
-                                        MyDataTable.InsertMData(HeaderID, _
+                                        Gateway.InsertMData(HeaderID, _
                                         CInt(CurrentSeqID), loopID, MySeq, MyHeader, _
                                         MySequence.ToString().Substring(currentLoop * InspectLen - startLoop _
                                         , startLoop + Math.Min(InspectLen, MySequence.Length - (currentLoop * InspectLen))))
@@ -2584,7 +2580,7 @@ Public Class frmMotifScore
                                     Next
                                 Else
 
-                                    MyDataTable.InsertMData(HeaderID, _
+                                    Gateway.InsertMData(HeaderID, _
                                     CInt(CurrentSeqID), 1, MySeq, MyHeader, MySequence.ToString())
 
                                 End If
@@ -2663,7 +2659,7 @@ Public Class frmMotifScore
                             startLoop = 20
                         End If
 
-                        MyDataTable.InsertMData(HeaderID, _
+                        Gateway.InsertMData(HeaderID, _
                         CInt(CurrentSeqID), loopID, MySeq, MyHeader, _
                         MySequence.ToString().Substring(currentLoop * InspectLen - startLoop _
                         , startLoop + Math.Min(InspectLen, MySequence.Length - (currentLoop * InspectLen))))
@@ -2671,7 +2667,7 @@ Public Class frmMotifScore
                     Next
                 Else
 
-                    MyDataTable.InsertMData(HeaderID, _
+                    Gateway.InsertMData(HeaderID, _
                     CInt(CurrentSeqID), 1, MySeq, MyHeader, MySequence.ToString())
 
                 End If
@@ -2681,9 +2677,9 @@ Public Class frmMotifScore
 
             End If
 
-            MyDataTable.CommitTransaction()
-            hasError = False
-            MyDataTable.CloseSharedConnection()
+            Gateway.CommitTransaction()
+            TransactionOpen = False
+            Gateway.CloseSharedConnection()
 
             ' This is reached only after the commit, so a failed load leaves the form's HeaderID
             ' at 0, as cmdNew_Click set it.
@@ -2695,11 +2691,11 @@ Public Class frmMotifScore
 
         Catch ex As Exception
 
-            If hasError Then
-                MyDataTable.RollbackTransaction()
+            If TransactionOpen Then
+                Gateway.RollbackTransaction()
             End If
 
-            MyDataTable.CloseSharedConnection()
+            Gateway.CloseSharedConnection()
 
             ShowError(ex, Nothing, Nothing, "")
 
@@ -2710,8 +2706,8 @@ Public Class frmMotifScore
             If Not sr Is Nothing Then sr.Close()
             sr = Nothing
 
-            MyDataTable.Dispose()
-            MyDataTable = Nothing
+            Gateway.Dispose()
+            Gateway = Nothing
 
         End Try
 
@@ -2762,7 +2758,7 @@ Public Class frmMotifScore
             With ofdNew
                 ' Path ends in Temp\ and creates that folder if it is missing, so the dialog opens
                 ' in the application folder.
-                .InitialDirectory = Path() & "..\"
+                .InitialDirectory = TempPath() & "..\"
                 .CheckFileExists = True
                 .Filter = "Text File (*.txt)|*.txt"
                 .Title = "Open file containing Score..."
