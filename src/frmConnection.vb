@@ -249,7 +249,6 @@ Public Class frmConnection
         Dim theConnection As SqlConnection
         Dim sb As New StringBuilder()
         Dim bOpened As Boolean
-        Dim sw As StreamWriter
         Dim sPath As String = ""
 
         Try
