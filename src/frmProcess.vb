@@ -53,7 +53,7 @@ Public Class frmProcess
         Dim Failed As myThread = Nothing
 
         For Each i As Integer In m_Threads
-            Dim Worker As myThread = CType(m_Threads.d(i), myThread)
+            Dim Worker As myThread = CType(m_Threads.Items(i), myThread)
             If Worker.workerThread.IsAlive Then Running = True
             If Worker.ProcessStatus = Constants.ProcessStatus.Failed Then Failed = Worker
         Next

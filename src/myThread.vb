@@ -103,15 +103,15 @@ Public Class Threads : Implements System.Collections.IEnumerable
         Private m_Threads As New ArrayList
         Private m_Position As Integer = -1
 
-        Public Sub New(ByVal inFiles As ArrayList)
+        Public Sub New(ByVal inThreads As ArrayList)
             ' This is the collection's own list, not a copy, so items added during enumeration
             ' are counted.
-            m_Threads = inFiles
+            m_Threads = inThreads
         End Sub
 
         Public ReadOnly Property Current() As Object Implements System.Collections.IEnumerator.Current
             Get
-                ' Returns the zero-based index rather than the myThread. Use it to index d.
+                ' Returns the zero-based index rather than the myThread. Use it to index Items.
                 Return m_Position
             End Get
         End Property
@@ -137,7 +137,7 @@ Public Class Threads : Implements System.Collections.IEnumerable
         m_Threads.Add(myThread)
     End Sub
 
-    Public ReadOnly Property d() As ArrayList
+    Public ReadOnly Property Items() As ArrayList
         Get
             Return m_Threads
         End Get

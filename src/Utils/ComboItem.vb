@@ -65,10 +65,10 @@ Namespace Utils
         Private m_Items As New ArrayList
         Private m_Position As Integer = -1
 
-        Public Sub New(ByVal inFiles As ArrayList)
+        Public Sub New(ByVal inItems As ArrayList)
             ' The list is held by reference, so changing Items during enumeration changes what
             ' MoveNext counts against.
-            m_Items = inFiles
+            m_Items = inItems
         End Sub
         ''' <summary>
         ''' Implements System.Collections.IEnumerator.Current
