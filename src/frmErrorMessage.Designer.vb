@@ -6,7 +6,7 @@ Partial Class frmErrorMessage
     Friend WithEvents lblError As System.Windows.Forms.Label
     Friend WithEvents ColumnHeader1 As System.Windows.Forms.ColumnHeader
     Friend WithEvents ColumnHeader2 As System.Windows.Forms.ColumnHeader
-    Friend WithEvents lblMesssage As System.Windows.Forms.Label
+    Friend WithEvents lblMessage As System.Windows.Forms.Label
     Friend WithEvents cmdShowDetails As System.Windows.Forms.Button
     Friend WithEvents picError As System.Windows.Forms.PictureBox
 
@@ -34,7 +34,7 @@ Partial Class frmErrorMessage
         Me.ColumnHeader2 = New System.Windows.Forms.ColumnHeader
         Me.lblError = New System.Windows.Forms.Label
         Me.cmdShowDetails = New System.Windows.Forms.Button
-        Me.lblMesssage = New System.Windows.Forms.Label
+        Me.lblMessage = New System.Windows.Forms.Label
         Me.picError = New System.Windows.Forms.PictureBox
         Me.SuspendLayout()
         '
@@ -86,14 +86,14 @@ Partial Class frmErrorMessage
         Me.cmdShowDetails.TabIndex = 4
         Me.cmdShowDetails.Text = "Show &Details"
         '
-        'lblMesssage
+        'lblMessage
         '
-        Me.lblMesssage.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.lblMesssage.ForeColor = System.Drawing.Color.Red
-        Me.lblMesssage.Location = New System.Drawing.Point(56, 8)
-        Me.lblMesssage.Name = "lblMesssage"
-        Me.lblMesssage.Size = New System.Drawing.Size(656, 64)
-        Me.lblMesssage.TabIndex = 5
+        Me.lblMessage.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.lblMessage.ForeColor = System.Drawing.Color.Red
+        Me.lblMessage.Location = New System.Drawing.Point(56, 8)
+        Me.lblMessage.Name = "lblMessage"
+        Me.lblMessage.Size = New System.Drawing.Size(656, 64)
+        Me.lblMessage.TabIndex = 5
         '
         'picError
         '
@@ -116,7 +116,7 @@ Partial Class frmErrorMessage
         Me.Controls.Add(Me.lblError)
         Me.Controls.Add(Me.lvProperties)
         Me.Controls.Add(Me.picError)
-        Me.Controls.Add(Me.lblMesssage)
+        Me.Controls.Add(Me.lblMessage)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.SizableToolWindow
         Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
         Me.MaximizeBox = False

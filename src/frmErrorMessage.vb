@@ -28,7 +28,7 @@ Public Class frmErrorMessage
     Public WriteOnly Property Exception() As System.Exception
         Set(ByVal Value As System.Exception)
             Try
-                lblMesssage.Text = Value.Message
+                lblMessage.Text = Value.Message
                 LoadProp(Value)
             Catch ex As System.Exception
                 System.Windows.Forms.MessageBox.Show(ex.Message)
@@ -90,14 +90,14 @@ Public Class frmErrorMessage
             lblError.Visible = True
             lvProperties.Visible = True
             picError.Visible = False
-            lblMesssage.Visible = False
+            lblMessage.Visible = False
             cmdShowDetails.Text = "Hide &Details"
         Else
             Me.Height = 150
             lblError.Visible = False
             lvProperties.Visible = False
             picError.Visible = True
-            lblMesssage.Visible = True
+            lblMessage.Visible = True
             cmdShowDetails.Text = "Show &Details"
         End If
         Application.DoEvents()
