@@ -166,9 +166,9 @@ Public Class frmMotifScore
         If cboDataSet.SelectedIndex = -1 Then Exit Sub
 
         Me.Cursor = Cursors.WaitCursor
-        ' LoadData2 makes the selected set the save target once the grid shows it, so after a
+        ' LoadData makes the selected set the save target once the grid shows it, so after a
         ' failed load the set still shown stays the target.
-        LoadData2(CInt(cboDataSet.SelectedItem.DataValue), _
+        LoadData(CInt(cboDataSet.SelectedItem.DataValue), _
             txtDescription.Text.Trim, _
             txtData.Text.Trim, _
             chkFlagged.Checked)
@@ -849,7 +849,7 @@ Public Class frmMotifScore
     ''' description, data text and flag. Errors are shown rather than thrown, so callers carry on
     ''' afterwards.
     ''' </summary>
-    Private Sub LoadData2(ByVal inHeaderID As Integer, ByVal Description As String, _
+    Private Sub LoadData(ByVal inHeaderID As Integer, ByVal Description As String, _
         ByVal Data As String, ByVal Flagged As Boolean)
 
         Dim ExportIntoMultipleFiles As Boolean
