@@ -20,13 +20,13 @@ Partial Public Class AssemblyInfo
         Public ReadOnly Property Company() As String Implements AssemblyInfo.IAssInfo.Company
             Get
                 'System.Reflection.AssemblyCompanyAttribute
-                Dim assCopy As AssemblyCompanyAttribute = _
+                Dim assCompany As AssemblyCompanyAttribute = _
                     CType(m_AssInfo.GetCustomAttributes(GetType(AssemblyCompanyAttribute), False) _
                     (0), AssemblyCompanyAttribute)
                 ' The (0) index above throws when the assembly declares no
                 ' AssemblyCompanyAttribute. Each attribute property below has the same
                 ' requirement for its own attribute.
-                Return assCopy.Company.ToString
+                Return assCompany.Company.ToString
             End Get
         End Property
         Public ReadOnly Property Copyright() As String Implements AssemblyInfo.IAssInfo.Copyright
@@ -42,28 +42,28 @@ Partial Public Class AssemblyInfo
         Public ReadOnly Property Description() As String Implements AssemblyInfo.IAssInfo.Description
             Get
                 'System.Reflection.AssemblyDescriptionAttribute
-                Dim assCopy As AssemblyDescriptionAttribute = _
+                Dim assDescription As AssemblyDescriptionAttribute = _
                     CType(m_AssInfo.GetCustomAttributes(GetType(AssemblyDescriptionAttribute), False) _
                     (0), AssemblyDescriptionAttribute)
-                Return assCopy.Description.ToString
+                Return assDescription.Description.ToString
             End Get
         End Property
         Public ReadOnly Property Product() As String Implements AssemblyInfo.IAssInfo.Product
             Get
                 'System.Reflection.AssemblyProductAttribute
-                Dim assCopy As AssemblyProductAttribute = _
+                Dim assProduct As AssemblyProductAttribute = _
                     CType(m_AssInfo.GetCustomAttributes(GetType(AssemblyProductAttribute), False) _
                     (0), AssemblyProductAttribute)
-                Return assCopy.Product.ToString
+                Return assProduct.Product.ToString
             End Get
         End Property
         Public ReadOnly Property Title() As String Implements AssemblyInfo.IAssInfo.Title
             Get
                 'System.Reflection.AssemblyTitleAttribute
-                Dim assCopy As AssemblyTitleAttribute = _
+                Dim assTitle As AssemblyTitleAttribute = _
                     CType(m_AssInfo.GetCustomAttributes(GetType(AssemblyTitleAttribute), False) _
                     (0), AssemblyTitleAttribute)
-                Return assCopy.Title.ToString
+                Return assTitle.Title.ToString
             End Get
         End Property
         Public ReadOnly Property Trademark() As String Implements AssemblyInfo.IAssInfo.Trademark
