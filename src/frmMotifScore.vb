@@ -2756,7 +2756,7 @@ Public Class frmMotifScore
 
         Try
             With ofdNew
-                ' Path ends in Temp\ and creates that folder if it is missing, so the dialog opens
+                ' TempPath ends in Temp\ and creates that folder if it is missing, so the dialog opens
                 ' in the application folder.
                 .InitialDirectory = TempPath() & "..\"
                 .CheckFileExists = True
